@@ -1,0 +1,51 @@
+Partial Class Form1
+    Inherits System.Windows.Forms.Form
+
+    Friend WithEvents fbdRomFolder As System.Windows.Forms.FolderBrowserDialog
+    Friend WithEvents MenuStrip1 As System.Windows.Forms.MenuStrip
+    Friend WithEvents FileToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents StatusStrip1 As System.Windows.Forms.StatusStrip
+    Friend WithEvents StatusLabel As System.Windows.Forms.ToolStripStatusLabel
+    Friend WithEvents tslSelected As System.Windows.Forms.ToolStripStatusLabel
+    Friend WithEvents tslAvailable As System.Windows.Forms.ToolStripStatusLabel
+    Friend WithEvents tslNeeded As System.Windows.Forms.ToolStripStatusLabel
+    Friend WithEvents tsProgressBar As System.Windows.Forms.ToolStripProgressBar
+    Friend WithEvents QuitToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents bwCopyDSX As System.ComponentModel.BackgroundWorker
+    Friend WithEvents bwRefreshROMs As System.ComponentModel.BackgroundWorker
+    Friend WithEvents BottomToolStripPanel As System.Windows.Forms.ToolStripPanel
+    Friend WithEvents TopToolStripPanel As System.Windows.Forms.ToolStripPanel
+    Friend WithEvents RightToolStripPanel As System.Windows.Forms.ToolStripPanel
+    Friend WithEvents LeftToolStripPanel As System.Windows.Forms.ToolStripPanel
+    Friend WithEvents ContentPanel As System.Windows.Forms.ToolStripContentPanel
+    Friend WithEvents lblFilter As System.Windows.Forms.Label
+    Friend WithEvents txtFilter As System.Windows.Forms.TextBox
+    Friend WithEvents DataGridView1 As System.Windows.Forms.DataGridView
+    Friend WithEvents chkTrimonCopy As System.Windows.Forms.CheckBox
+    Friend WithEvents btnCopyDSX As System.Windows.Forms.Button
+    Friend WithEvents btnRefreshDSX As System.Windows.Forms.Button
+    Friend WithEvents Label1 As System.Windows.Forms.Label
+    Friend WithEvents cboDSX As System.Windows.Forms.ComboBox
+    Friend WithEvents Label2 As System.Windows.Forms.Label
+    Friend WithEvents txtROMPath As System.Windows.Forms.TextBox
+    Friend WithEvents btnBrowse As System.Windows.Forms.Button
+    Friend WithEvents chkSubFolders As System.Windows.Forms.CheckBox
+    Friend WithEvents btnROMRefresh As System.Windows.Forms.Button
+    Friend WithEvents SplitContainer1 As System.Windows.Forms.SplitContainer
+    Friend WithEvents ctxtmnuROMListCell As System.Windows.Forms.ContextMenuStrip
+    Friend WithEvents SendToSyncListToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ViewMoreInfoToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ctxtmnuROMListCol As System.Windows.Forms.ContextMenuStrip
+    Friend WithEvents GameIconToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents GameTitleToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents SizeToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents GameCodeToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents FileNameToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents FolderToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ZIPRARToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents btnQueue As System.Windows.Forms.Button
+    Friend WithEvents ListViewQueue As System.Windows.Forms.ListView
+    Friend WithEvents colQueueName As System.Windows.Forms.ColumnHeader
+    Friend WithEvents colQueuePercent As System.Windows.Forms.ColumnHeader
+    Friend WithEvents colQueueStatus As System.Windows.Forms.ColumnHeader
+End Class
