@@ -21,6 +21,16 @@ Partial Public Class Form1
         btnROMRefresh.Enabled = System.IO.Directory.Exists(txtROMPath.Text)
     End Sub
 
+    Private Sub txtFilter_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles txtFilter.TextChanged
+        ' Rows whose title does not hold the text, case ignored, are hidden. The current cell is
+        ' let go first, since its row may be hidden.
+        DataGridView1.CurrentCell = Nothing
+        For Each odrRow As DataGridViewRow In DataGridView1.Rows
+            odrRow.Visible = ("" & odrRow.Cells(colGameTitle.Index).Value).ToLower.Contains(txtFilter.Text.ToLower)
+        Next
+        RefreshStatusBarLabels()
+    End Sub
+
     Private Sub btnROMRefresh_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnROMRefresh.Click
         ' The button caption doubles as the scan state. "Stop" means the worker is running, and
         ' CancelAsync only requests cancellation, which the worker has to notice.

@@ -11,13 +11,13 @@ Partial Public Class Form1
         Me.Text = "DS-X Manager v" & My.Application.Info.Version.ToString
 
         Try
-            ' The relative paths here resolve against the working directory. transfer.lst is
+            ' The relative paths here resolve against the working directory. Transfer.lst is
             ' emptied on every start.
             File.Delete("temp")
         Catch
 
         End Try
-        File.WriteAllText("transfer.lst", "")
+        File.WriteAllText("Transfer.lst", "")
 
         If Not Directory.Exists("Cache") Then
             Directory.CreateDirectory("Cache")
@@ -56,7 +56,46 @@ Partial Public Class Form1
 
     Private Sub ShowSyncList()
         DataGridView1.Rows.Clear()
+        For Each Queued As String In File.ReadAllLines("Transfer.lst")
+            Dim Fields() As String = Split(Queued, "<#>")
+            Dim row(DataGridView1.ColumnCount - 1) As Object
+            For intI As Integer = 0 To QueueColumns.Length - 1
+                row(QueueColumns(intI).Index) = Fields(intI)
+            Next
+            DataGridView1.Rows.Add(row)
+        Next
+    End Sub
 
+    ''' <summary>
+    ''' The columns that fields 0 to 9 of a Transfer.lst line hold; field 10 is the percent done.
+    ''' </summary>
+    Private Function QueueColumns() As DataGridViewColumn()
+        Return New DataGridViewColumn() {colGameTitle, colVersion, colFullPath, colFileSizeLong, colTrimSizeLong, colGameCode, colFileName, colFolder, colZipRar, colSaveProfile}
+    End Function
+
+    Private Sub btnQueue_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnQueue.Click, SendToSyncListToolStripMenuItem.Click
+        ' One line a game. Line breaks and "<" would break the line and field format, so they are
+        ' left out of the text.
+        For Each odrRow As DataGridViewRow In DataGridView1.SelectedRows
+            Dim Fields As New List(Of String)
+            For Each Column As DataGridViewColumn In QueueColumns()
+                Fields.Add(("" & odrRow.Cells(Column.Index).Value).Replace(vbCr, " ").Replace(vbLf, " ").Replace("<", ""))
+            Next
+            File.AppendAllText("Transfer.lst", String.Join("<#>", Fields) & "<#>0" & vbNewLine)
+        Next
+        RefreshQueue()
+    End Sub
+
+    ''' <summary>
+    ''' One ListViewQueue item a Transfer.lst line, in the file's order, since bwCopyDSX uses the
+    ''' line number as the item index.
+    ''' </summary>
+    Private Sub RefreshQueue()
+        ListViewQueue.Items.Clear()
+        For Each Queued As String In File.ReadAllLines("Transfer.lst")
+            Dim Fields() As String = Split(Queued, "<#>")
+            ListViewQueue.Items.Add(New ListViewItem(New String() {Fields(6), IIf(Fields(10) = "100", "Finished", "Queued"), Fields(10)}))
+        Next
     End Sub
 
 
@@ -192,7 +231,7 @@ Partial Public Class Form1
 
                     row(DataGridView1.Columns("colTrimSizeLong").Index) = TrimSize
                     row(DataGridView1.Columns("colFileSizeLong").Index) = foundFile.Length
-                    row(DataGridView1.Columns("colFullPath").Index) = foundFile.DirectoryName & "\" & foundFile.Name
+                    row(DataGridView1.Columns("colFullPath").Index) = foundFile.FullName
                     row(DataGridView1.Columns(colSaveProfile.Name).Index) = "None"
                     row(DataGridView1.Columns(colRating.Name).Index) = "N/A"
                     row(DataGridView1.Columns(colComments.Name).Index) = ""
@@ -370,5 +409,159 @@ Partial Public Class Form1
     Private Sub QuitToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles QuitToolStripMenuItem.Click
         Me.Close()
     End Sub
+
+    Private Sub FileToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles FileToolStripMenuItem.Click
+        SaveDataBaseToolStripMenuItem.Enabled = DisplayedLibrary
+    End Sub
+
+#Region "Columns"
+
+    ''' <summary>
+    ''' The column menu lists the first 12 columns in the grid's own order, so item i stands for
+    ''' column i.
+    ''' </summary>
+    Private Sub ColumnchkboxRefresh()
+        For intI As Integer = 0 To 11
+            CType(ctxtmnuROMListCol.Items(intI), ToolStripMenuItem).Checked = DataGridView1.Columns(intI).Visible
+        Next
+    End Sub
+
+    Private Sub ctxtmnuROMListCol_Opening(ByVal sender As System.Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles ctxtmnuROMListCol.Opening
+        ColumnchkboxRefresh()
+    End Sub
+
+    Private Sub GameIconToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles GameIconToolStripMenuItem.Click, _
+        GameTitleToolStripMenuItem.Click, VersionToolStripMenuItem.Click, SizeToolStripMenuItem.Click, GameCodeToolStripMenuItem.Click, _
+        FileNameToolStripMenuItem.Click, FolderToolStripMenuItem.Click, ZIPRARToolStripMenuItem.Click, FullPathToolStripMenuItem.Click, _
+        SaveProfileToolStripMenuItem2.Click, RatingToolStripMenuItem.Click, CommentsToolStripMenuItem.Click
+        ' CheckOnClick has already turned the check over when Click comes.
+        DataGridView1.Columns(ctxtmnuROMListCol.Items.IndexOf(sender)).Visible = sender.Checked
+    End Sub
+
+    Private Sub DataGridView1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles DataGridView1.Click
+        ' A mouse click comes with MouseEventArgs.
+        Dim Mouse As MouseEventArgs = e
+        Dim Hit As DataGridView.HitTestInfo = DataGridView1.HitTest(Mouse.X, Mouse.Y)
+        If Hit.Type = DataGridViewHitTestType.ColumnHeader Then
+            If Mouse.Button = MouseButtons.Right Then
+                ctxtmnuROMListCol.Show(DataGridView1, Mouse.Location)
+            ElseIf Hit.ColumnIndex = colSize.Index Then
+                DataGridView1.Sort(colFileSizeLong, IIf(colSizeAsc, ListSortDirection.Ascending, ListSortDirection.Descending))
+                colSizeAsc = Not colSizeAsc
+            End If
+        ElseIf Hit.Type = DataGridViewHitTestType.Cell AndAlso Mouse.Button = MouseButtons.Right Then
+            If Not DataGridView1.Rows(Hit.RowIndex).Selected Then
+                DataGridView1.ClearSelection()
+                DataGridView1.Rows(Hit.RowIndex).Selected = True
+            End If
+            ctxtmnuROMListCell.Show(DataGridView1, Mouse.Location)
+        End If
+        RefreshStatusBarLabels()
+    End Sub
+
+#End Region
+
+#Region "Rating and Save Profile"
+
+    ''' <summary>
+    ''' The rating an item stands for, as its text shows; Unrated is stored as N/A.
+    ''' </summary>
+    Private Function ItemRating(ByVal Item As ToolStripItem) As String
+        Return IIf(Item Is UnratedToolStripMenuItem, "N/A", Item.Text)
+    End Function
+
+    Private Sub Stars5ToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Stars5ToolStripMenuItem.Click, _
+        Stars4ToolStripMenuItem.Click, Stars3ToolStripMenuItem.Click, Stars2ToolStripMenuItem.Click, Stars1ToolStripMenuItem.Click, _
+        Stars0ToolStripMenuItem.Click, UnratedToolStripMenuItem.Click
+        For Each odrRow As DataGridViewRow In DataGridView1.SelectedRows
+            odrRow.Cells(colRating.Index).Value = ItemRating(sender)
+            Dim Game As Integer = LibraryIndex(odrRow)
+            If Game <> -1 Then MyLibrary(colRating.Index, Game) = ItemRating(sender)
+        Next
+    End Sub
+
+    Private Sub RatingMenuItem1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles RatingMenuItem1.Click
+        For Each Item As ToolStripItem In RatingMenuItem1.DropDownItems
+            If TypeOf Item Is ToolStripMenuItem Then
+                CType(Item, ToolStripMenuItem).Checked = ItemRating(Item) = DataGridView1.SelectedRows(0).Cells(colRating.Index).Value
+            End If
+        Next
+    End Sub
+
+    Private Sub ctxtmnuSaveProfile_Opening(ByVal sender As System.Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles ctxtmnuSaveProfile.Opening
+        For Each Item As ToolStripMenuItem In ctxtmnuSaveProfile.Items
+            Item.Checked = Item.Text = DataGridView1.SelectedRows(0).Cells(colSaveProfile.Index).Value
+        Next
+    End Sub
+
+#End Region
+
+#Region "My Library"
+
+    ''' <summary>
+    ''' MyLibrary holds one game a column: MyLibrary(column index, game), the icon as PNG in
+    ''' Base64. Override Database saves it here.
+    ''' </summary>
+    Private ReadOnly LibraryFile As String = Path.Combine("Cache", "MyLibrary.bin")
+
+    ''' <summary>
+    ''' Reads the saved library the first time it is needed after a start.
+    ''' </summary>
+    Private Sub LoadLibrary()
+        If MyLibrary Is Nothing Then
+            If File.Exists(LibraryFile) Then
+                Using Saved As FileStream = File.OpenRead(LibraryFile)
+                    MyLibrary = New Runtime.Serialization.Formatters.Binary.BinaryFormatter().Deserialize(Saved)
+                End Using
+            Else
+                ReDim MyLibrary(DataGridView1.ColumnCount - 1, -1)
+            End If
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' The library entry of a grid row, found by its full path and file name; -1 when it has none.
+    ''' </summary>
+    Private Function LibraryIndex(ByVal odrRow As DataGridViewRow) As Integer
+        LoadLibrary()
+        For Game As Integer = 0 To MyLibrary.GetUpperBound(1)
+            If MyLibrary(colFullPath.Index, Game) = "" & odrRow.Cells(colFullPath.Index).Value AndAlso _
+                MyLibrary(colFileName.Index, Game) = "" & odrRow.Cells(colFileName.Index).Value Then Return Game
+        Next
+        Return -1
+    End Function
+
+    Private Sub AddToMyLibraryToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles AddToMyLibraryToolStripMenuItem.Click
+        For Each odrRow As DataGridViewRow In DataGridView1.SelectedRows
+            If LibraryIndex(odrRow) = -1 Then
+                Dim Game As Integer = MyLibrary.GetLength(1)
+                ReDim Preserve MyLibrary(DataGridView1.ColumnCount - 1, Game)
+                For intI As Integer = 0 To DataGridView1.ColumnCount - 1
+                    MyLibrary(intI, Game) = "" & odrRow.Cells(intI).Value
+                Next
+                If TypeOf odrRow.Cells(colGameIcon.Index).Value Is Image Then
+                    Using Png As New MemoryStream
+                        CType(odrRow.Cells(colGameIcon.Index).Value, Image).Save(Png, Imaging.ImageFormat.Png)
+                        MyLibrary(colGameIcon.Index, Game) = Convert.ToBase64String(Png.ToArray)
+                    End Using
+                End If
+            End If
+        Next
+    End Sub
+
+    Private Sub SaveDataBaseToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles SaveDataBaseToolStripMenuItem.Click
+        LoadLibrary()
+        Using Saved As FileStream = File.Create(LibraryFile)
+            Call New Runtime.Serialization.Formatters.Binary.BinaryFormatter().Serialize(Saved, MyLibrary)
+        End Using
+    End Sub
+
+    Private Sub ToolStripMenuItem1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ToolStripMenuItem1.Click
+        Dim NewNode As TreeNode = TreeView1.Nodes("nodeMyLib").Nodes("nodeCustom").Nodes.Add("New Node")
+        NewNode.EnsureVisible()
+        NewNode.BeginEdit()
+    End Sub
+
+#End Region
 
 End Class

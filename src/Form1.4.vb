@@ -244,7 +244,7 @@ Partial Public Class Form1
                         ndsData(DataGridView1.Columns("colZipRar").Index) = ""
                         ndsData(DataGridView1.Columns("colTrimSizeLong").Index) = TrimSize
                         ndsData(DataGridView1.Columns("colFileSizeLong").Index) = fileObject.Length
-                        ndsData(DataGridView1.Columns("colFullPath").Index) = fileObject.DirectoryName & "\" & fileObject.Name
+                        ndsData(DataGridView1.Columns("colFullPath").Index) = fileObject.FullName
 
                         ndsData(DataGridView1.Columns(colSaveProfile.Name).Index) = "None"
                         ndsData(DataGridView1.Columns(colRating.Name).Index) = "N/A"
@@ -422,7 +422,7 @@ Partial Public Class Form1
                                     zipData(DataGridView1.Columns("colZipRar").Index) = fileObject.Name
                                     zipData(DataGridView1.Columns("colTrimSizeLong").Index) = TrimSize
                                     zipData(DataGridView1.Columns("colFileSizeLong").Index) = zipEntry.Size
-                                    zipData(DataGridView1.Columns("colFullPath").Index) = fileObject.DirectoryName & "\" & fileObject.Name
+                                    zipData(DataGridView1.Columns("colFullPath").Index) = fileObject.FullName
 
                                     zipData(DataGridView1.Columns(colSaveProfile.Name).Index) = "None"
                                     zipData(DataGridView1.Columns(colRating.Name).Index) = "N/A"
@@ -624,7 +624,7 @@ Partial Public Class Form1
                                                     rarRowData(DataGridView1.Columns("colZipRar").Index) = fileObject.Name
                                                     rarRowData(DataGridView1.Columns("colTrimSizeLong").Index) = TrimSize
                                                     rarRowData(DataGridView1.Columns("colFileSizeLong").Index) = rarFoundFile.UnpSize
-                                                    rarRowData(DataGridView1.Columns("colFullPath").Index) = fileObject.DirectoryName & "\" & fileObject.Name
+                                                    rarRowData(DataGridView1.Columns("colFullPath").Index) = fileObject.FullName
 
                                                     rarRowData(DataGridView1.Columns(colSaveProfile.Name).Index) = "None"
                                                     rarRowData(DataGridView1.Columns(colRating.Name).Index) = "N/A"
@@ -664,5 +664,113 @@ Partial Public Class Form1
         bwRefreshROMs.ReportProgress(100, 0)
 
     End Sub
+
+    Private Sub bwRefreshROMs_ProgressChanged(ByVal sender As Object, ByVal e As System.ComponentModel.ProgressChangedEventArgs) Handles bwRefreshROMs.ProgressChanged
+        Select Case e.ProgressPercentage
+            Case 0
+                ' The ZIP reads can report a little past 100.
+                tsProgressBar.Value = Math.Min(100, CInt(e.UserState))
+            Case 1
+                StatusLabel.Text = e.UserState
+            Case 2
+                DataGridView1.Rows.Add(CType(e.UserState, Object()))
+            Case 100
+                tsProgressBar.Value = 0
+        End Select
+    End Sub
+
+    ''' <summary>
+    ''' Runs after the scan ends or stops, and gives the controls locked by btnROMRefresh back.
+    ''' </summary>
+    Private Sub bwRefreshROMs_RunWorkerCompleted(ByVal sender As Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs) Handles bwRefreshROMs.RunWorkerCompleted
+        TreeView1.Enabled = True
+        txtROMPath.Enabled = True
+        chkSubFolders.Enabled = True
+        btnBrowse.Enabled = True
+        btnROMRefresh.Text = "Refresh"
+        tsProgressBar.Value = 0
+        StatusLabel.Text = "Ready"
+    End Sub
+
+#Region "Tree view"
+
+    ''' <summary>
+    ''' Every node's view runs through bwTreeViewSelect. A worker still busy with the previous
+    ''' node is stopped first, and ProgressChanged drops what it still reports.
+    ''' </summary>
+    Private Sub TreeView1_AfterSelect(ByVal sender As Object, ByVal e As System.Windows.Forms.TreeViewEventArgs) Handles TreeView1.AfterSelect
+        Do While bwTreeViewSelect.IsBusy
+            bwTreeViewSelect.CancelAsync()
+            Application.DoEvents()
+        Loop
+        SelectedNode = TreeView1.SelectedNode
+        DisplayedLibrary = InNode(SelectedNode, "nodeMyLib")
+        DataGridView1.Rows.Clear()
+        bwTreeViewSelect.RunWorkerAsync()
+    End Sub
+
+    ''' <summary>
+    ''' True when Node is the node named Name or lies under it.
+    ''' </summary>
+    Private Function InNode(ByVal Node As TreeNode, ByVal Name As String) As Boolean
+        Do Until Node Is Nothing OrElse Node.Name = Name
+            Node = Node.Parent
+        Loop
+        Return Node IsNot Nothing
+    End Function
+
+    ''' <summary>
+    ''' Gathers the library games that SelectedNode shows and hands each row over with tag 0. The
+    ''' DS-X and Sync List nodes fill the grid on the UI thread, so only their name goes over, with
+    ''' tag 1. Custom nodes and Search show an empty grid.
+    ''' </summary>
+    Private Sub bwTreeViewSelect_DoWork(ByVal sender As Object, ByVal e As System.ComponentModel.DoWorkEventArgs) Handles bwTreeViewSelect.DoWork
+        If SelectedNode.Name = "nodeDSX" OrElse SelectedNode.Name = "nodeSync" Then
+            bwTreeViewSelect.ReportProgress(1, SelectedNode.Name)
+        ElseIf DisplayedLibrary AndAlso Not InNode(SelectedNode, "nodeCustom") Then
+            LoadLibrary()
+            For Game As Integer = 0 To MyLibrary.GetUpperBound(1)
+                If bwTreeViewSelect.CancellationPending Then Exit Sub
+                Dim Shown As Boolean = True
+                Select Case If(SelectedNode.Parent Is Nothing, "", SelectedNode.Parent.Name)
+                    Case "Node13"
+                        ' By Region: the fourth letter of the code, as in NTR-ABCE-USA.
+                        Shown = Mid(MyLibrary(colGameCode.Index, Game), 8, 1) = SelectedNode.Name.Substring(7)
+                    Case "Node18"
+                        Shown = MyLibrary(colRating.Index, Game) = IIf(SelectedNode.Name = "nodeStarsNull", "N/A", SelectedNode.Text)
+                    Case "Node0"
+                        ' By Card Size: "16MB" matches the size text's "Card: 16.00MB".
+                        Dim Size As String = MyLibrary(colSize.Index, Game)
+                        Shown = Val(SelectedNode.Text) = Val(Mid(Size, InStr(Size, "Card: ") + 6))
+                End Select
+                If Shown Then
+                    Dim row(DataGridView1.ColumnCount - 1) As Object
+                    For intI As Integer = 1 To row.Length - 1
+                        row(intI) = MyLibrary(intI, Game)
+                    Next
+                    If MyLibrary(colGameIcon.Index, Game) <> "" Then
+                        row(colGameIcon.Index) = New Bitmap(New MemoryStream(Convert.FromBase64String(MyLibrary(colGameIcon.Index, Game))))
+                    End If
+                    ' The byte counts go back to numbers, so the Size sort compares them as such.
+                    row(colTrimSizeLong.Index) = CLng(row(colTrimSizeLong.Index))
+                    row(colFileSizeLong.Index) = CLng(row(colFileSizeLong.Index))
+                    bwTreeViewSelect.ReportProgress(0, row)
+                End If
+            Next
+        End If
+    End Sub
+
+    Private Sub bwTreeViewSelect_ProgressChanged(ByVal sender As Object, ByVal e As System.ComponentModel.ProgressChangedEventArgs) Handles bwTreeViewSelect.ProgressChanged
+        If bwTreeViewSelect.CancellationPending Then
+        ElseIf e.ProgressPercentage = 0 Then
+            DataGridView1.Rows.Add(CType(e.UserState, Object()))
+        ElseIf e.UserState = "nodeDSX" Then
+            ShowDSX()
+        Else
+            ShowSyncList()
+        End If
+    End Sub
+
+#End Region
 
 End Class

@@ -591,13 +591,60 @@ Partial Public Class Form1
     ''' </summary>
     Private Function GetAppsTarget(ByVal Name As String) As String
         ' DriveLetter must end with a separator because "apps" is appended directly: "E:\" gives
-        ' "E:\apps\".
-        Dim BaseDir As String = Path.GetFullPath(DriveLetter & "apps\")
+        ' "E:\apps\", and "/" under Mono gives "/apps/".
+        Dim BaseDir As String = Path.GetFullPath(DriveLetter & "apps" & Path.DirectorySeparatorChar)
         Dim Target As String = Path.GetFullPath(Path.Combine(BaseDir, Name))
         If Not Target.StartsWith(BaseDir, StringComparison.OrdinalIgnoreCase) Then
             Throw New IOException("Invalid file name: " & Name)
         End If
         Return Target
+    End Function
+
+    ''' <summary>
+    ''' Draws the 32x32 banner icon: 4x4 tiles of 8x8 pixels, tiles row by row, two 4-bit pixels a
+    ''' byte with the low nibble first. Palette entries are 16-bit little-endian, 5 bits each of red,
+    ''' green and blue from the low bits up; colour 0 stays transparent.
+    ''' </summary>
+    Private Function GetIcon(ByVal Tiles() As Byte, ByVal Palette() As Byte) As Bitmap
+        Dim Icon As New Bitmap(32, 32)
+        For Pixel As Integer = 0 To 1023
+            Dim Tile As Integer = Pixel \ 64
+            Dim Index As Integer = (Tiles(Pixel \ 2) >> ((Pixel Mod 2) * 4)) And &HF
+            If Index <> 0 Then
+                Dim Colour As Integer = Palette(Index * 2) Or (CInt(Palette(Index * 2 + 1)) << 8)
+                Icon.SetPixel((Tile Mod 4) * 8 + Pixel Mod 8, (Tile \ 4) * 8 + (Pixel Mod 64) \ 8, _
+                    Color.FromArgb((Colour And 31) * 255 \ 31, ((Colour >> 5) And 31) * 255 \ 31, ((Colour >> 10) And 31) * 255 \ 31))
+            End If
+        Next
+        Return Icon
+    End Function
+
+    ''' <summary>
+    ''' The header/banner cache: one .hdr and one .bnr file in Cache/ a game, named after the game
+    ''' code's bytes in hex and the ROM version, so any code makes a valid file name.
+    ''' </summary>
+    Private Function CacheFile(ByVal Code As String, ByVal Version As Integer) As String
+        Return Path.Combine("Cache", BitConverter.ToString(Encoding.ASCII.GetBytes(Code)) & "_" & Version)
+    End Function
+
+    Private Function IsInDb(ByVal Code As String, ByVal Version As Integer) As Boolean
+        Return File.Exists(CacheFile(Code, Version) & ".bnr")
+    End Function
+
+    ''' <summary>
+    ''' The banner is written last, so IsInDb only finds games whose header is stored too.
+    ''' </summary>
+    Private Sub AppendDB(ByVal Code As String, ByVal Version As Integer, ByVal Header() As Byte, ByVal Banner() As Byte)
+        File.WriteAllBytes(CacheFile(Code, Version) & ".hdr", Header)
+        File.WriteAllBytes(CacheFile(Code, Version) & ".bnr", Banner)
+    End Sub
+
+    Private Function GetHeaderDB(ByVal Code As String, ByVal Version As Integer) As Byte()
+        Return File.ReadAllBytes(CacheFile(Code, Version) & ".hdr")
+    End Function
+
+    Private Function GetBannerDB(ByVal Code As String, ByVal Version As Integer) As Byte()
+        Return File.ReadAllBytes(CacheFile(Code, Version) & ".bnr")
     End Function
 
 End Class

@@ -206,6 +206,146 @@ Partial Public Class Form1
     Private Shared Sub RARSetCallback(ByVal hArcData As IntPtr, ByVal EP As RARCallBack, ByVal UserData As Long) 'Not sure if necessary
     End Sub
 
+    ''' <summary>
+    ''' The structures below follow unrar.dll's documented layout field for field; the wide names
+    ''' are 16-bit characters, as on Windows.
+    ''' </summary>
+    <StructLayout(LayoutKind.Sequential, CharSet:=CharSet.Ansi)> _
+    Private Structure RARHeaderData
+        <MarshalAs(UnmanagedType.ByValTStr, SizeConst:=260)> Public ArcName As String
+        <MarshalAs(UnmanagedType.ByValTStr, SizeConst:=260)> Public FileName As String
+        Public Flags As Integer
+        Public PackSize As Integer
+        Public UnpSize As Integer
+        Public HostOS As Integer
+        Public FileCRC As Integer
+        Public FileTime As Integer
+        Public UnpVer As Integer
+        Public Method As Integer
+        Public FileAttr As Integer
+        <MarshalAs(UnmanagedType.LPStr)> Public CmtBuf As String
+        Public CmtBufSize As Integer
+        Public CmtSize As Integer
+        Public CmtState As Integer
+    End Structure
+
+    <StructLayout(LayoutKind.Sequential, CharSet:=CharSet.Ansi)> _
+    Private Structure RARHeaderDataEx
+        <MarshalAs(UnmanagedType.ByValTStr, SizeConst:=1024)> Public ArcName As String
+        <MarshalAs(UnmanagedType.ByValArray, SizeConst:=2048)> Public ArcNameW As Byte()
+        <MarshalAs(UnmanagedType.ByValTStr, SizeConst:=1024)> Public FileName As String
+        <MarshalAs(UnmanagedType.ByValArray, SizeConst:=2048)> Public FileNameW As Byte()
+        Public Flags As Integer
+        Public PackSize As Integer
+        Public PackSizeHigh As Integer
+        Public UnpSize As Integer
+        Public UnpSizeHigh As Integer
+        Public HostOS As Integer
+        Public FileCRC As Integer
+        Public FileTime As Integer
+        Public UnpVer As Integer
+        Public Method As Integer
+        Public FileAttr As Integer
+        <MarshalAs(UnmanagedType.LPStr)> Public CmtBuf As String
+        Public CmtBufSize As Integer
+        Public CmtSize As Integer
+        Public CmtState As Integer
+        <MarshalAs(UnmanagedType.ByValArray, SizeConst:=1024)> Public Reserved As Integer()
+    End Structure
+
+    <StructLayout(LayoutKind.Sequential, CharSet:=CharSet.Ansi)> _
+    Private Structure RAROpenArchiveData
+        <MarshalAs(UnmanagedType.LPStr)> Public ArcName As String
+        Public OpenMode As Integer
+        Public OpenResult As Integer
+        <MarshalAs(UnmanagedType.LPStr)> Public CmtBuf As String
+        Public CmtBufSize As Integer
+        Public CmtSize As Integer
+        Public CmtState As Integer
+    End Structure
+
+    <StructLayout(LayoutKind.Sequential, CharSet:=CharSet.Ansi)> _
+    Private Structure RAROpenArchiveDataEx
+        <MarshalAs(UnmanagedType.LPStr)> Public ArcName As String
+        <MarshalAs(UnmanagedType.LPWStr)> Public ArcNameW As String
+        Public OpenMode As Integer
+        Public OpenResult As Integer
+        <MarshalAs(UnmanagedType.LPStr)> Public CmtBuf As String
+        Public CmtBufSize As Integer
+        Public CmtSize As Integer
+        Public CmtState As Integer
+        Public Flags As Integer
+        <MarshalAs(UnmanagedType.ByValArray, SizeConst:=32)> Public Reserved As Integer()
+    End Structure
+
+    ''' <summary>
+    ''' unrar.dll calls this with a UCM_ message; for UCM_PROCESSDATA, P1 points at the unpacked
+    ''' block and P2 is its length. Returning -1 stops the unpacking.
+    ''' </summary>
+    Private Delegate Function RARCallBack(ByVal msg As Integer, ByVal UserData As IntPtr, ByVal P1 As IntPtr, ByVal P2 As IntPtr) As Integer
+
+    ''' <summary>
+    ''' One archive entry as listed; a Structure, so each Add to a Collection keeps its own copy.
+    ''' </summary>
+    Private Structure RAREntry
+        Public FileName As String
+        Public FileNameW As String
+        Public PackSize As Long
+        Public UnpSize As Long
+        Public FileCRC As Integer
+    End Structure
+
+    Private Enum FileOpenMode
+        RARModeFileList = RAR_OM_LIST
+        RARModeExtract = RAR_OM_EXTRACT
+    End Enum
+
+    Private Enum FileOperation
+        RARSkip = RAR_SKIP
+    End Enum
+
+    Private Enum FileErrors
+        ERAR_SUCCESS = 0
+    End Enum
+
+    ''' <summary>
+    ''' Scan callback: gathers the unpacked bytes until the header and the banner it points at
+    ''' (little-endian offset at header 0x68) are both in hand, then stops the unpacking.
+    ''' </summary>
+    Private Function RARCBReadPeek(ByVal msg As Integer, ByVal UserData As IntPtr, ByVal P1 As IntPtr, ByVal P2 As IntPtr) As Integer
+        If msg = UCM_PROCESSDATA Then
+            Dim OldLength As Integer = RARData.Length
+            ReDim Preserve RARData(OldLength + P2.ToInt32 - 1)
+            Marshal.Copy(P1, RARData, OldLength, P2.ToInt32)
+            If RARData.Length >= RARHeader.Length Then
+                Array.Copy(RARData, RARHeader, RARHeader.Length)
+                Dim Offset As Long = BitConverter.ToUInt32(RARHeader, &H68)
+                If RARData.Length >= Offset + RARBanner.Length Then
+                    Array.Copy(RARData, Offset, RARBanner, 0, RARBanner.Length)
+                    Return -1
+                End If
+            End If
+        End If
+        Return 1
+    End Function
+
+    ''' <summary>
+    ''' Copy callback: appends each unpacked block to temp and reports the share of
+    ''' RARFileSizeLong written so far.
+    ''' </summary>
+    Private Function RARCBReadCopy(ByVal msg As Integer, ByVal UserData As IntPtr, ByVal P1 As IntPtr, ByVal P2 As IntPtr) As Integer
+        If msg = UCM_PROCESSDATA Then
+            Dim Block(P2.ToInt32 - 1) As Byte
+            Marshal.Copy(P1, Block, 0, Block.Length)
+            Using TempFile As New FileStream("temp", FileMode.Append, FileAccess.Write)
+                TempFile.Write(Block, 0, Block.Length)
+                bwCopyDSX.ReportProgress(0, TempFile.Length / RARFileSizeLong * 100)
+            End Using
+            bwCopyDSX.ReportProgress(1, "Extracting")
+        End If
+        Return 1
+    End Function
+
 #End Region
 
 End Class
