@@ -22,9 +22,7 @@ Partial Public Class Form1
     End Sub
 
     Private Sub txtFilter_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles txtFilter.TextChanged
-        ' Rows whose title does not hold the text, case ignored, are hidden. The current cell is
-        ' let go first, since its row may be hidden.
-        DataGridView1.CurrentCell = Nothing
+        ' Rows whose title does not hold the text, case ignored, are hidden.
         For Each odrRow As DataGridViewRow In DataGridView1.Rows
             odrRow.Visible = ("" & odrRow.Cells(colGameTitle.Index).Value).ToLower.Contains(txtFilter.Text.ToLower)
         Next

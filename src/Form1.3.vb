@@ -37,9 +37,12 @@ Partial Public Class Form1
         colComments.Visible = My.Settings.colCommentsVisible
         ColumnchkboxRefresh()
         ' columnOrder must hold at least 12 comma-separated integers. Only the first 12 columns
-        ' are reordered.
-        For intI As Integer = 0 To 11
-            DataGridView1.Columns(intI).DisplayIndex = My.Settings.columnOrder.Split(",")(intI)
+        ' are reordered: each goes to the end, lowest saved DisplayIndex first, so they stand in the
+        ' saved order. Setting the saved values one by one moves columns already placed, and
+        ' Mono's grid breaks ties between equal DisplayIndex values by column index.
+        Dim Order() As String = My.Settings.columnOrder.Split(",")
+        For Each intI As Integer In Enumerable.Range(0, 12).OrderBy(Function(i) CInt(Order(i)))
+            DataGridView1.Columns(intI).DisplayIndex = DataGridView1.ColumnCount - 1
         Next
 
         txtROMPath.Text = My.Settings.ROMPath
@@ -536,7 +539,7 @@ Partial Public Class Form1
             If LibraryIndex(odrRow) = -1 Then
                 Dim Game As Integer = MyLibrary.GetLength(1)
                 ReDim Preserve MyLibrary(DataGridView1.ColumnCount - 1, Game)
-                For intI As Integer = 0 To DataGridView1.ColumnCount - 1
+                For intI As Integer = 1 To DataGridView1.ColumnCount - 1
                     MyLibrary(intI, Game) = "" & odrRow.Cells(intI).Value
                 Next
                 If TypeOf odrRow.Cells(colGameIcon.Index).Value Is Image Then

@@ -574,8 +574,10 @@ Partial Public Class Form1
     Private Sub bwCopyDSX_RunWorkerCompleted(ByVal sender As Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs) Handles bwCopyDSX.RunWorkerCompleted
 
         ' This runs on the UI thread after DoWork returns, including after cancellation, and
-        ' restores the controls for the next run.
+        ' restores the controls for the next run. ProgressChanged reads QueuePos after the worker
+        ' may have moved on, so the queue list is rebuilt from Transfer.lst to show each line's end.
         RefreshDSX()
+        RefreshQueue()
         btnDelete.Enabled = False
         cboDSX.Enabled = True
         btnRefreshDSX.Enabled = True

@@ -1,0 +1,112 @@
+Imports DS_X_Manager
+
+''' <summary>
+''' Jobs 5 to 7: queueing games in Transfer.lst, the Sync List, copying to the DS-X and its view.
+''' </summary>
+Public Class CopyTests
+
+    ''' <summary>
+    ''' The fields of each Transfer.lst line, keyed by the .nds name in field 6.
+    ''' </summary>
+    Private Function QueueLines() As Dictionary(Of String, String())
+        Return File.ReadAllLines("Transfer.lst").Select(Function(Line) Split(Line, "<#>")).ToDictionary(Function(Fields) Fields(6))
+    End Function
+
+    ''' <summary>
+    ''' Points DriveLetter at a folder of the test's, clicks Copy to Device with nothing selected in
+    ''' the grid, and waits for the copy.
+    ''' </summary>
+    Private Function CopyQueue(ByVal Form As Form1, ByVal Trim As Boolean) As String
+        Dim Drive As String = Path.Combine(Environment.CurrentDirectory, "dsx-" & Trim) & Path.DirectorySeparatorChar
+        Directory.CreateDirectory(Drive)
+        SetField(Form, "DriveLetter", Drive)
+        Form.chkTrimonCopy.Checked = Trim
+        Form.DataGridView1.ClearSelection()
+        Form.btnCopyDSX.PerformClick()
+        PumpUntil(Function() Not Form.bwCopyDSX.IsBusy)
+        Return Drive
+    End Function
+
+    <Fact>
+    Public Sub QueueCopyAndShowDSX()
+        Dim Work As String = NewWorkFolder()
+        Dim Alpha() As Byte = MakeRom("AAAE", "Alpha Game", 9000)
+        Dim Gamma() As Byte = MakeRom("CCCJ", "Gamma" & vbLf & "Game<1>", 12000)
+        File.WriteAllBytes(Path.Combine(Work, "alpha.nds"), Alpha)
+        MakeZip(Path.Combine(Work, "pack.zip"), Entry("gamma.nds", Gamma))
+        Dim Form As Form1 = StartForm()
+        Scan(Form, Work)
+        SelectRows(Form, "Alpha Game", "Gamma" & vbLf & "Game<1>")
+        Form.btnQueue.PerformClick()
+
+        Dim Lines As Dictionary(Of String, String()) = QueueLines()
+        Assert.Equal(2, Lines.Count)
+        Assert.Equal(New String() {"Alpha Game", "1.2", Path.Combine(Work, "alpha.nds"), "9000", "8186", "NTR-AAAE-USA", "alpha.nds", "", "", "None", "0"}, Lines("alpha.nds"))
+        Assert.Equal(New String() {"Gamma Game1>", "1.2", Path.Combine(Work, "pack.zip"), "12000", "11186", "NTR-CCCJ-JPN", "gamma.nds", "", "pack.zip", "None", "0"}, Lines("gamma.nds"))
+        Assert.Equal(Lines.Keys, Form.ListViewQueue.Items.Cast(Of ListViewItem).Select(Function(Item) Item.Text))
+        Assert.Equal("Queued", Form.ListViewQueue.Items(0).SubItems(1).Text)
+
+        ' The Sync List node shows the queued games.
+        SelectNode(Form, Form.TreeView1.Nodes("nodeSync"))
+        Assert.Equal(New String() {"alpha.nds", "gamma.nds"}, Form.DataGridView1.Rows.Cast(Of DataGridViewRow).Select(Function(Row) CStr(Cell(Form, Row, "colFileName"))).OrderBy(Function(N) N))
+
+        ' A whole copy is written in full 1 MiB blocks, the tail zeros.
+        Dim Drive As String = CopyQueue(Form, False)
+        Dim Copied() As Byte = File.ReadAllBytes(Path.Combine(Drive, "apps", "alpha.nds"))
+        Assert.Equal(1048576, Copied.Length)
+        Assert.Equal(Alpha, Copied.Take(Alpha.Length))
+        Assert.True(Copied.Skip(Alpha.Length).All(Function(B) B = 0), "zeros")
+        Assert.Equal(Gamma, File.ReadAllBytes(Path.Combine(Drive, "apps", "gamma.nds")).Take(Gamma.Length))
+        Assert.True(QueueLines.Values.All(Function(Fields) Fields(10) = "100"), File.ReadAllText("Transfer.lst"))
+        Assert.True(Form.ListViewQueue.Items.Cast(Of ListViewItem).All(Function(Item) Item.SubItems(1).Text = "Finished" AndAlso Item.SubItems(2).Text = "100"), String.Join(",", Form.ListViewQueue.Items.Cast(Of ListViewItem).Select(Function(Item) Item.SubItems(1).Text & Item.SubItems(2).Text)))
+
+        ' The DS-X node lists what apps/ holds.
+        SetField(Form, "DriveLetter", Drive)
+        SelectNode(Form, Form.TreeView1.Nodes("nodeDSX"))
+        Assert.Equal(New String() {"Alpha Game", "Gamma" & vbLf & "Game<1>"}, Form.DataGridView1.Rows.Cast(Of DataGridViewRow).Select(Function(Row) CStr(Cell(Form, Row, "colGameTitle"))).OrderBy(Function(T) T))
+        Assert.Equal(Path.Combine(Drive, "apps", "alpha.nds"), Cell(Form, RowOf(Form, "colGameTitle", "Alpha Game"), "colFullPath"))
+        Form.Close()
+    End Sub
+
+    <Fact>
+    Public Sub TrimmedCopyFromNdsAndZip()
+        Dim Work As String = NewWorkFolder()
+        Dim Alpha() As Byte = MakeRom("AAAE", "Alpha Game", 9000)
+        Dim Gamma() As Byte = MakeRom("CCCJ", "Gamma Game", 12000)
+        File.WriteAllBytes(Path.Combine(Work, "alpha.nds"), Alpha)
+        MakeZip(Path.Combine(Work, "pack.zip"), Entry("gamma.nds", Gamma))
+        Dim Form As Form1 = StartForm()
+        Scan(Form, Work)
+        SelectRows(Form, "Alpha Game", "Gamma Game")
+        Form.btnQueue.PerformClick()
+        Dim Drive As String = CopyQueue(Form, True)
+        Assert.Equal(Alpha.Take(8186), File.ReadAllBytes(Path.Combine(Drive, "apps", "alpha.nds")))
+        Assert.Equal(Gamma.Take(11186), File.ReadAllBytes(Path.Combine(Drive, "apps", "gamma.nds")))
+        Form.Close()
+    End Sub
+
+    <Fact>
+    Public Sub CopyFromRarWholeAndTrimmed()
+        Dim Work As String = NewWorkFolder()
+        Dim Two() As Byte = MakeRom("SSSK", "Rar Two", 20000)
+        MakeRar(Path.Combine(Work, "games.rar"), Entry("one.nds", MakeRom("RRRE", "Rar One")), Entry("two.nds", Two))
+        Dim Form As Form1 = StartForm()
+        Scan(Form, Work)
+        SelectRows(Form, "Rar Two")
+        Form.btnQueue.PerformClick()
+        Dim Drive As String = CopyQueue(Form, False)
+        Dim Copied() As Byte = File.ReadAllBytes(Path.Combine(Drive, "apps", "two.nds"))
+        Assert.Equal(1048576, Copied.Length)
+        Assert.Equal(Two, Copied.Take(Two.Length))
+
+        ' Queued again, copied trimmed to a fresh drive.
+        File.WriteAllText("Transfer.lst", "")
+        SelectRows(Form, "Rar Two")
+        Form.btnQueue.PerformClick()
+        Drive = CopyQueue(Form, True)
+        Assert.Equal(Two.Take(20000 - 814), File.ReadAllBytes(Path.Combine(Drive, "apps", "two.nds")))
+        Assert.Equal("Finished", Form.ListViewQueue.Items(0).SubItems(1).Text)
+        Form.Close()
+    End Sub
+
+End Class
