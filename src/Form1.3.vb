@@ -61,9 +61,10 @@ Partial Public Class Form1
         DataGridView1.Rows.Clear()
         For Each Queued As String In File.ReadAllLines("Transfer.lst")
             Dim Fields() As String = Split(Queued, "<#>")
+            Dim Columns() As DataGridViewColumn = QueueColumns()
             Dim row(DataGridView1.ColumnCount - 1) As Object
-            For intI As Integer = 0 To QueueColumns.Length - 1
-                row(QueueColumns(intI).Index) = Fields(intI)
+            For intI As Integer = 0 To Columns.Length - 1
+                row(Columns(intI).Index) = Fields(intI)
             Next
             DataGridView1.Rows.Add(row)
         Next

@@ -27,17 +27,26 @@ Public Class CopyTests
         Return Drive
     End Function
 
+    ''' <summary>
+    ''' Scans the working folder holding Alpha as alpha.nds and Gamma as gamma.nds in pack.zip, and
+    ''' queues both with the Queue button.
+    ''' </summary>
+    Private Function QueueBoth(ByVal Alpha() As Byte, ByVal Gamma() As Byte, ByVal GammaTitle As String) As Form1
+        File.WriteAllBytes("alpha.nds", Alpha)
+        MakeZip("pack.zip", Entry("gamma.nds", Gamma))
+        Dim Form As Form1 = StartForm()
+        Scan(Form, Environment.CurrentDirectory)
+        SelectRows(Form, "Alpha Game", GammaTitle)
+        Form.btnQueue.PerformClick()
+        Return Form
+    End Function
+
     <Fact>
     Public Sub QueueCopyAndShowDSX()
         Dim Work As String = NewWorkFolder()
         Dim Alpha() As Byte = MakeRom("AAAE", "Alpha Game", 9000)
         Dim Gamma() As Byte = MakeRom("CCCJ", "Gamma" & vbLf & "Game<1>", 12000)
-        File.WriteAllBytes(Path.Combine(Work, "alpha.nds"), Alpha)
-        MakeZip(Path.Combine(Work, "pack.zip"), Entry("gamma.nds", Gamma))
-        Dim Form As Form1 = StartForm()
-        Scan(Form, Work)
-        SelectRows(Form, "Alpha Game", "Gamma" & vbLf & "Game<1>")
-        Form.btnQueue.PerformClick()
+        Dim Form As Form1 = QueueBoth(Alpha, Gamma, "Gamma" & vbLf & "Game<1>")
 
         Dim Lines As Dictionary(Of String, String()) = QueueLines()
         Assert.Equal(2, Lines.Count)
@@ -55,10 +64,10 @@ Public Class CopyTests
         Dim Copied() As Byte = File.ReadAllBytes(Path.Combine(Drive, "apps", "alpha.nds"))
         Assert.Equal(1048576, Copied.Length)
         Assert.Equal(Alpha, Copied.Take(Alpha.Length))
-        Assert.True(Copied.Skip(Alpha.Length).All(Function(B) B = 0), "zeros")
+        Assert.True(Copied.Skip(Alpha.Length).All(Function(B) B = 0))
         Assert.Equal(Gamma, File.ReadAllBytes(Path.Combine(Drive, "apps", "gamma.nds")).Take(Gamma.Length))
-        Assert.True(QueueLines.Values.All(Function(Fields) Fields(10) = "100"), File.ReadAllText("Transfer.lst"))
-        Assert.True(Form.ListViewQueue.Items.Cast(Of ListViewItem).All(Function(Item) Item.SubItems(1).Text = "Finished" AndAlso Item.SubItems(2).Text = "100"), String.Join(",", Form.ListViewQueue.Items.Cast(Of ListViewItem).Select(Function(Item) Item.SubItems(1).Text & Item.SubItems(2).Text)))
+        Assert.Equal(New String() {"100", "100"}, QueueLines.Values.Select(Function(Fields) Fields(10)))
+        Assert.Equal(New String() {"Finished 100", "Finished 100"}, Form.ListViewQueue.Items.Cast(Of ListViewItem).Select(Function(Item) Item.SubItems(1).Text & " " & Item.SubItems(2).Text))
 
         ' The DS-X node lists what apps/ holds.
         SetField(Form, "DriveLetter", Drive)
@@ -70,15 +79,10 @@ Public Class CopyTests
 
     <Fact>
     Public Sub TrimmedCopyFromNdsAndZip()
-        Dim Work As String = NewWorkFolder()
+        NewWorkFolder()
         Dim Alpha() As Byte = MakeRom("AAAE", "Alpha Game", 9000)
         Dim Gamma() As Byte = MakeRom("CCCJ", "Gamma Game", 12000)
-        File.WriteAllBytes(Path.Combine(Work, "alpha.nds"), Alpha)
-        MakeZip(Path.Combine(Work, "pack.zip"), Entry("gamma.nds", Gamma))
-        Dim Form As Form1 = StartForm()
-        Scan(Form, Work)
-        SelectRows(Form, "Alpha Game", "Gamma Game")
-        Form.btnQueue.PerformClick()
+        Dim Form As Form1 = QueueBoth(Alpha, Gamma, "Gamma Game")
         Dim Drive As String = CopyQueue(Form, True)
         Assert.Equal(Alpha.Take(8186), File.ReadAllBytes(Path.Combine(Drive, "apps", "alpha.nds")))
         Assert.Equal(Gamma.Take(11186), File.ReadAllBytes(Path.Combine(Drive, "apps", "gamma.nds")))
