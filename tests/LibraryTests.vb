@@ -34,6 +34,8 @@ Public Class LibraryTests
         SelectNode(Form, LibraryNode(Form, "nodeAll"))
         Assert.Equal(New String() {"Alpha Game", "Beta Game"}, Titles(Form))
         Assert.IsType(Of Bitmap)(Cell(Form, Form.DataGridView1.Rows(0), "colGameIcon"))
+        ' A new selection while the last one is still gathered replaces it.
+        Form.TreeView1.SelectedNode = LibraryNode(Form)
         SelectNode(Form, LibraryNode(Form, "By Region", "nodeRegP"))
         Assert.Equal(New String() {"Beta Game"}, Titles(Form))
         SelectNode(Form, LibraryNode(Form, "By Rating", "nodeStars4"))
