@@ -223,12 +223,11 @@ Partial Public Class Form1
                                     End If
 
                                     ' ReDim without Preserve gives back a zeroed 1,048,576-byte
-                                    ' buffer. Without trimming, the whole buffer is written on
-                                    ' each pass. A 3,000,000-byte file therefore leaves a
-                                    ' 3,145,728-byte copy whose tail is zeros.
+                                    ' buffer. Without trimming, only the bytes read are written,
+                                    ' so the copy equals the source.
                                     ReDim Buffer(Buffer.Length - 1)
 
-                                    DSXFS.Read(Buffer, 0, Buffer.Length)
+                                    sizeRead = DSXFS.Read(Buffer, 0, Buffer.Length)
 
                                     ' When trimming, the block that crosses StopLength is cut
                                     ' short. With StopLength 5,000,000 and 4,194,304 bytes already
@@ -237,7 +236,7 @@ Partial Public Class Form1
                                         Dim KeepSize As Integer = StopLength - PCFS.Position
                                         PCFS.Write(Buffer, 0, KeepSize)
                                     Else
-                                        PCFS.Write(Buffer, 0, Buffer.Length)
+                                        PCFS.Write(Buffer, 0, sizeRead)
                                     End If
 
                                     bwCopyDSX.ReportProgress(0, (DSXFS.Position / StopLength) * 100)
@@ -394,13 +393,13 @@ Partial Public Class Form1
 
                                     ReDim Buffer(Buffer.Length - 1)
 
-                                    DSXFS.Read(Buffer, 0, Buffer.Length)
+                                    Dim sizeRead As Integer = DSXFS.Read(Buffer, 0, Buffer.Length)
 
                                     If chkTrimonCopy.Checked = True AndAlso PCFS.Position + Buffer.Length > StopLength Then
                                         Dim KeepSize As Integer = StopLength - PCFS.Position
                                         PCFS.Write(Buffer, 0, KeepSize)
                                     Else
-                                        PCFS.Write(Buffer, 0, Buffer.Length)
+                                        PCFS.Write(Buffer, 0, sizeRead)
                                     End If
 
                                     bwCopyDSX.ReportProgress(0, (DSXFS.Position / StopLength) * 100)
@@ -465,13 +464,13 @@ Partial Public Class Form1
 
                                     ReDim Buffer(Buffer.Length - 1)
 
-                                    DSXFS.Read(Buffer, 0, Buffer.Length)
+                                    Dim sizeRead As Integer = DSXFS.Read(Buffer, 0, Buffer.Length)
 
                                     If chkTrimonCopy.Checked = True AndAlso PCFS.Position + Buffer.Length > StopLength Then
                                         Dim KeepSize As Integer = StopLength - PCFS.Position
                                         PCFS.Write(Buffer, 0, KeepSize)
                                     Else
-                                        PCFS.Write(Buffer, 0, Buffer.Length)
+                                        PCFS.Write(Buffer, 0, sizeRead)
                                     End If
 
                                     bwCopyDSX.ReportProgress(0, (DSXFS.Position / StopLength) * 100)

@@ -59,13 +59,10 @@ Public Class CopyTests
         SelectNode(Form, Form.TreeView1.Nodes("nodeSync"))
         Assert.Equal(New String() {"alpha.nds", "gamma.nds"}, Form.DataGridView1.Rows.Cast(Of DataGridViewRow).Select(Function(Row) CStr(Cell(Form, Row, "colFileName"))).OrderBy(Function(N) N))
 
-        ' A whole copy is written in full 1 MiB blocks, the tail zeros.
+        ' A whole copy equals the game, from the .nds and from the .zip entry.
         Dim Drive As String = CopyQueue(Form, False)
-        Dim Copied() As Byte = File.ReadAllBytes(Path.Combine(Drive, "apps", "alpha.nds"))
-        Assert.Equal(1048576, Copied.Length)
-        Assert.Equal(Alpha, Copied.Take(Alpha.Length))
-        Assert.True(Copied.Skip(Alpha.Length).All(Function(B) B = 0))
-        Assert.Equal(Gamma, File.ReadAllBytes(Path.Combine(Drive, "apps", "gamma.nds")).Take(Gamma.Length))
+        Assert.Equal(Alpha, File.ReadAllBytes(Path.Combine(Drive, "apps", "alpha.nds")))
+        Assert.Equal(Gamma, File.ReadAllBytes(Path.Combine(Drive, "apps", "gamma.nds")))
         Assert.Equal(New String() {"100", "100"}, QueueLines.Values.Select(Function(Fields) Fields(10)))
         Assert.Equal(New String() {"Finished 100", "Finished 100"}, Form.ListViewQueue.Items.Cast(Of ListViewItem).Select(Function(Item) Item.SubItems(1).Text & " " & Item.SubItems(2).Text))
 
@@ -99,9 +96,7 @@ Public Class CopyTests
         SelectRows(Form, "Rar Two")
         Form.btnQueue.PerformClick()
         Dim Drive As String = CopyQueue(Form, False)
-        Dim Copied() As Byte = File.ReadAllBytes(Path.Combine(Drive, "apps", "two.nds"))
-        Assert.Equal(1048576, Copied.Length)
-        Assert.Equal(Two, Copied.Take(Two.Length))
+        Assert.Equal(Two, File.ReadAllBytes(Path.Combine(Drive, "apps", "two.nds")))
 
         ' Queued again, copied trimmed to a fresh drive.
         File.WriteAllText("Transfer.lst", "")
