@@ -59,9 +59,9 @@ Partial Public Class Form1
 
     Private Sub ShowSyncList()
         DataGridView1.Rows.Clear()
+        Dim Columns() As DataGridViewColumn = QueueColumns()
         For Each Queued As String In File.ReadAllLines("Transfer.lst")
             Dim Fields() As String = Split(Queued, "<#>")
-            Dim Columns() As DataGridViewColumn = QueueColumns()
             Dim row(DataGridView1.ColumnCount - 1) As Object
             For intI As Integer = 0 To Columns.Length - 1
                 row(Columns(intI).Index) = Fields(intI)
