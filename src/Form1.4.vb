@@ -328,11 +328,14 @@ Partial Public Class Form1
                                         ' A ZipInputStream only reads forward, so the bytes
                                         ' between the header and the banner are read and dropped
                                         ' in 1 KB chunks. zipTemp keeps the last chunk for the
-                                        ' copy below.
+                                        ' copy below. An entry that ends before the banner stops
+                                        ' the skip, and the copy below then fails this archive.
                                         Do Until zipStreamPos >= BannerOffset
                                             zipTempByteRead = zipStream.Read(zipTemp, 0, zipTemp.Length)
                                             If zipTempByteRead > 0 Then
                                                 zipStreamPos = zipStreamPos + zipTempByteRead
+                                            Else
+                                                Exit Do
                                             End If
                                         Loop
 
@@ -543,9 +546,9 @@ Partial Public Class Form1
                                                 ReDim RARHeader(510)
                                                 ReDim RARBanner(2111)
 
-                                                ' The delegate is held in a variable so it stays
-                                                ' reachable while unrar calls back into it during
-                                                ' RARProcessFile.
+                                                ' The delegate is held in a variable and kept alive
+                                                ' past RARProcessFile, so it stays reachable while
+                                                ' unrar calls back into it.
                                                 rarDelegateCallBack = New RARCallBack(AddressOf RARCBReadPeek)
                                                 RARSetCallback(rarEntryHandle, rarDelegateCallBack, 0)
                                                 ' Operation 1 tests the entry: it is decompressed
@@ -554,6 +557,7 @@ Partial Public Class Form1
                                                 ' RARHeader and RARBanner are reset just above so
                                                 ' bytes from the previous game are not carried over.
                                                 rarProcessResult = RARProcessFile(rarEntryHandle, 1, "", "")
+                                                GC.KeepAlive(rarDelegateCallBack)
 
                                                 ' Both 0 and 21 count as a usable read. Any other
                                                 ' result ends the walk of this archive.
@@ -631,6 +635,7 @@ Partial Public Class Form1
                                                     rarRowData(DataGridView1.Columns(colComments.Name).Index) = ""
 
                                                     If bwRefreshROMs.CancellationPending Then
+                                                        RARCloseArchive(rarEntryHandle)
                                                         Exit Sub
                                                     Else
                                                         bwRefreshROMs.ReportProgress(2, rarRowData)

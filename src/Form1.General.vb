@@ -36,10 +36,12 @@ Partial Public Class Form1
                     For i As Integer = 1 To CopyQueue.Length - 1
                         CopyQueue(i) = CopyQueue(i).Substring(2)
                     Next
-                    ' QueuePos counts every line, done or not, and ProgressChanged uses it as a
-                    ' row index. ListViewQueue rows must therefore be in the same order as the
-                    ' lines of Transfer.lst.
+                    ' QueuePos counts every line, done or not, and is reported first, so that
+                    ' ProgressChanged uses it as the row index of the reports that follow.
+                    ' ListViewQueue rows must therefore be in the same order as the lines of
+                    ' Transfer.lst.
                     QueuePos += 1
+                    bwCopyDSX.ReportProgress(2, QueuePos)
 
                     ' Each line needs at least 11 fields. A shorter or blank line throws here,
                     ' outside the Try, and ends the worker. Field 10 is the progress value, and
@@ -48,6 +50,7 @@ Partial Public Class Form1
 
                         Dim DSXFS As FileStream = Nothing
                         Dim PCFS As FileStream = Nothing
+                        Dim ZipRead As ZipInputStream = Nothing
 
                         Try
 
@@ -101,6 +104,10 @@ Partial Public Class Form1
                                 Exit Sub
                             End If
 
+                            ' A temp file left by an earlier line is removed, so an archive
+                            ' without the entry has no temp to copy and ends in the error handler.
+                            If File.Exists("temp") Then File.Delete("temp")
+
                             If CopyQueue(2).ToString.ToLower.EndsWith(".zip") Then
 
                                 'ZIP file handling
@@ -109,7 +116,7 @@ Partial Public Class Form1
                                 ZipTool.CreateEmptyDirectories = False
 
                                 bwCopyDSX.ReportProgress(1, "Opening")
-                                Dim ZipRead As ZipInputStream = New ZipInputStream(File.OpenRead(CopyQueue(2)))
+                                ZipRead = New ZipInputStream(File.OpenRead(CopyQueue(2)))
                                 Dim ZipItem As ZipEntry = ZipRead.GetNextEntry()
                                 Dim FileFound As Boolean = False
                                 Dim sizeRead As Integer
@@ -157,6 +164,10 @@ Partial Public Class Form1
                                                         PCFS.Close()
                                                     Catch ex As Exception
                                                     End Try
+                                                    Try
+                                                        ZipRead.Close()
+                                                    Catch ex As Exception
+                                                    End Try
                                                     Exit Sub
                                                 End If
                                                 ReDim Buffer(Buffer.Length - 1)
@@ -177,6 +188,7 @@ Partial Public Class Form1
                                     Try
                                         ZipItem = ZipRead.GetNextEntry()
                                     Catch ex As Exception
+                                        ZipItem = Nothing
                                     End Try
                                 End While
                                 ZipRead.Close()
@@ -344,6 +356,7 @@ Partial Public Class Form1
                                                     RARSetCallback(hArcData, CallBackProc, 0)
 
                                                     RARCount = RARProcessFile(hArcData, 1, "", "")
+                                                    GC.KeepAlive(CallBackProc)
                                                     ' Any return code other than success or 21 stops the
                                                     ' header scan.
                                                     If RARCount = FileErrors.ERAR_SUCCESS Or RARCount = 21 Then
@@ -502,6 +515,10 @@ Partial Public Class Form1
                                 PCFS.Close()
                             Catch ex2 As Exception
                             End Try
+                            Try
+                                ZipRead.Close()
+                            Catch ex2 As Exception
+                            End Try
                         End Try
 
                     End If
@@ -525,7 +542,7 @@ Partial Public Class Form1
 
             For Each Queued In CopyQueue4
                 Dim QueueSplit1() As String = Queued.Split("<")
-                For i As Integer = 0 To QueueSplit1.Length - 1 Step 1
+                For i As Integer = 1 To QueueSplit1.Length - 1 Step 1
                     QueueSplit1(i) = QueueSplit1(i).Substring(2)
 
                 Next
@@ -550,14 +567,16 @@ Partial Public Class Form1
 
         Try
 
-            ' ProgressPercentage selects the meaning: 0 carries a percent in UserState, and 1
-            ' carries status text for column 1.
+            ' ProgressPercentage selects the meaning: 0 carries a percent in UserState, 1
+            ' carries status text for column 1, and 2 the row that the next reports are for.
             If e.ProgressPercentage = 0 AndAlso e.UserState <> Nothing Then
                 ' Values over 100 are shown as 100, and reaching 100 sets the status to Finished.
-                ListViewQueue.Items(QueuePos).SubItems(2).Text = IIf(e.UserState > 100, 100, e.UserState)
-                If e.UserState >= 100 Then ListViewQueue.Items(QueuePos).SubItems(1).Text = "Finished"
+                ListViewQueue.Items(QueueRow).SubItems(2).Text = IIf(e.UserState > 100, 100, e.UserState)
+                If e.UserState >= 100 Then ListViewQueue.Items(QueueRow).SubItems(1).Text = "Finished"
             ElseIf e.ProgressPercentage = 1 AndAlso e.UserState <> Nothing Then
-                ListViewQueue.Items(QueuePos).SubItems(1).Text = CStr(e.UserState)
+                ListViewQueue.Items(QueueRow).SubItems(1).Text = CStr(e.UserState)
+            ElseIf e.ProgressPercentage = 2 Then
+                QueueRow = e.UserState
             End If
 
         Catch ex As Exception
@@ -573,8 +592,8 @@ Partial Public Class Form1
     Private Sub bwCopyDSX_RunWorkerCompleted(ByVal sender As Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs) Handles bwCopyDSX.RunWorkerCompleted
 
         ' This runs on the UI thread after DoWork returns, including after cancellation, and
-        ' restores the controls for the next run. ProgressChanged reads QueuePos after the worker
-        ' may have moved on, so the queue list is rebuilt from Transfer.lst to show each line's end.
+        ' restores the controls for the next run. The queue list is rebuilt from Transfer.lst to
+        ' show each line's end.
         RefreshDSX()
         RefreshQueue()
         btnDelete.Enabled = False

@@ -100,6 +100,7 @@ Partial Public Class Form1
     Private TotalAvailable As Long = 0
     Private TotalNeeded As Long = 0
     Private QueuePos As Integer
+    Private QueueRow As Integer
     Private colSizeAsc As Boolean = True
     Private SelectedNode As TreeNode
     ''' <summary>

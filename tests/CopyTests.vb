@@ -13,18 +13,41 @@ Public Class CopyTests
     End Function
 
     ''' <summary>
+    ''' The error boxes that the copies showed, each closed once it was seen.
+    ''' </summary>
+    Private ReadOnly Errors As New List(Of Form)
+
+    ''' <summary>
     ''' Points DriveLetter at a folder of the test's, clicks Copy to Device with nothing selected in
     ''' the grid, and waits for the copy.
     ''' </summary>
-    Private Function CopyQueue(ByVal Form As Form1, ByVal Trim As Boolean) As String
-        Dim Drive As String = Path.Combine(Environment.CurrentDirectory, "dsx-" & Trim) & Path.DirectorySeparatorChar
+    Private Function CopyQueue(ByVal Form As Form1, ByVal Trim As Boolean, Optional ByVal Drive As String = Nothing) As String
+        Drive = If(Drive, Path.Combine(Environment.CurrentDirectory, "dsx-" & Trim) & Path.DirectorySeparatorChar)
         Directory.CreateDirectory(Drive)
         SetField(Form, "DriveLetter", Drive)
         Form.chkTrimonCopy.Checked = Trim
         Form.DataGridView1.ClearSelection()
         Form.btnCopyDSX.PerformClick()
-        PumpUntil(Function() Not Form.bwCopyDSX.IsBusy)
+        PumpUntil(Function()
+                      For Each Box As Form In Application.OpenForms.Cast(Of Form).Where(Function(F) F.Text = "Error!" AndAlso Not Errors.Contains(F)).ToList
+                          Errors.Add(Box)
+                          Box.BeginInvoke(New MethodInvoker(AddressOf Box.Close))
+                      Next
+                      Return Not Form.bwCopyDSX.IsBusy
+                  End Function)
         Return Drive
+    End Function
+
+    ''' <summary>
+    ''' Queues the game Title again, rewrites its archive with Rewrite so that it no longer holds
+    ''' the game, and copies it to a fresh drive, after a copy that unpacked the game to temp.
+    ''' </summary>
+    Private Function CopyMissingEntry(ByVal Form As Form1, ByVal Title As String, ByVal Rewrite As Action) As String
+        File.WriteAllText("Transfer.lst", "")
+        SelectRows(Form, Title)
+        Form.btnQueue.PerformClick()
+        Rewrite()
+        Return CopyQueue(Form, False, Path.Combine(Environment.CurrentDirectory, "dsx-missing") & Path.DirectorySeparatorChar)
     End Function
 
     ''' <summary>
@@ -59,8 +82,14 @@ Public Class CopyTests
         SelectNode(Form, Form.TreeView1.Nodes("nodeSync"))
         Assert.Equal(New String() {"alpha.nds", "gamma.nds"}, Form.DataGridView1.Rows.Cast(Of DataGridViewRow).Select(Function(Row) CStr(Cell(Form, Row, "colFileName"))).OrderBy(Function(N) N))
 
-        ' A whole copy equals the game, from the .nds and from the .zip entry.
+        ' A whole copy equals the game, from the .nds and from the .zip entry. Each game is shown
+        ' Finished when its own copy ends.
+        Dim Shown As New List(Of String)
+        AddHandler Form.bwCopyDSX.ProgressChanged, Sub(Sender, Args)
+                                                       If TypeOf Args.UserState Is Integer AndAlso Args.UserState = 100 Then Shown.Add(String.Join(" ", Form.ListViewQueue.Items.Cast(Of ListViewItem).Select(Function(Item) Item.SubItems(1).Text)))
+                                                   End Sub
         Dim Drive As String = CopyQueue(Form, False)
+        Assert.Equal(New String() {"Finished Queued", "Finished Finished"}, Shown)
         Assert.Equal(Alpha, File.ReadAllBytes(Path.Combine(Drive, "apps", "alpha.nds")))
         Assert.Equal(Gamma, File.ReadAllBytes(Path.Combine(Drive, "apps", "gamma.nds")))
         Assert.Equal(New String() {"100", "100"}, QueueLines.Values.Select(Function(Fields) Fields(10)))
@@ -83,6 +112,11 @@ Public Class CopyTests
         Dim Drive As String = CopyQueue(Form, True)
         Assert.Equal(Alpha.Take(8186), File.ReadAllBytes(Path.Combine(Drive, "apps", "alpha.nds")))
         Assert.Equal(Gamma.Take(11186), File.ReadAllBytes(Path.Combine(Drive, "apps", "gamma.nds")))
+
+        ' A .zip that no longer holds the game: the error is shown and nothing is copied.
+        Drive = CopyMissingEntry(Form, "Gamma Game", Sub() MakeZip("pack.zip", Entry("other.nds", Gamma)))
+        Assert.Single(Errors)
+        Assert.False(File.Exists(Path.Combine(Drive, "apps", "gamma.nds")))
         Form.Close()
     End Sub
 
@@ -105,6 +139,11 @@ Public Class CopyTests
         Drive = CopyQueue(Form, True)
         Assert.Equal(Two.Take(20000 - 814), File.ReadAllBytes(Path.Combine(Drive, "apps", "two.nds")))
         Assert.Equal("Finished", Form.ListViewQueue.Items(0).SubItems(1).Text)
+
+        ' A .rar that no longer holds the game: the error is shown and nothing is copied.
+        Drive = CopyMissingEntry(Form, "Rar Two", Sub() MakeRar(Path.Combine(Work, "games.rar"), Entry("one.nds", Two)))
+        Assert.Single(Errors)
+        Assert.False(File.Exists(Path.Combine(Drive, "apps", "two.nds")))
         Form.Close()
     End Sub
 

@@ -69,6 +69,8 @@ Public Class ScanTests
             Bytes(i) = &HFF
         Next
         File.WriteAllBytes(Path.Combine(Work, "bad.zip"), Bytes)
+        ' A game cut off before its banner.
+        MakeZip(Path.Combine(Work, "short.zip"), Entry("short.nds", MakeRom("SHRE", "Short Game").Take(1024).ToArray))
         File.WriteAllBytes(Path.Combine(Work, "zeta.nds"), MakeRom("ZZZE", "Zeta Game"))
         Dim Form As Form1 = StartForm()
         Scan(Form, Work)
