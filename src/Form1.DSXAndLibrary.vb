@@ -220,12 +220,11 @@ Partial Public Class Form1
                     ' size is that value plus 186 bytes.
                     TrimSize = Convert.ToInt64(TrimSizeA(3) & TrimSizeA(2) & TrimSizeA(1) & TrimSizeA(0), 16) + 186
                     ROMReader.Close()
-                    ' The card size is 2^(header byte 20 + 20), divided by 1048576 and by 8.
-                    ' ERAR_SMALL_BUF supplies only its value 20 here. A header byte of 7 gives
-                    ' 2^27 / 1048576 / 8 = 16.00MB.
+                    ' The card size is 2^(header byte 20 + 20), divided by 1048576 and by 8. A
+                    ' header byte of 7 gives 2^27 / 1048576 / 8 = 16.00MB.
                     row(DataGridView1.Columns(colSize.Name).Index) = "Trimmed: " & Format(TrimSize / 1048576, "###.00MB") & vbNewLine & _
                     "File: " & Format(foundFile.Length / 1048576, "###.00MB") & vbNewLine & _
-                    "Card: " & Format(((2 ^ (Convert.ToInt32(CardSize) + ERAR_SMALL_BUF)) / 1024 / 1024 / 8), "###.00MB")
+                    "Card: " & Format(((2 ^ (Convert.ToInt32(CardSize) + 20)) / 1024 / 1024 / 8), "###.00MB")
 
                     ' A file directly in apps keeps its full directory here, because the pattern
                     ' needs the trailing backslash.

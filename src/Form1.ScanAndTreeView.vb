@@ -127,9 +127,8 @@ Partial Public Class Form1
                         ' The two bytes are joined as decimal text, not combined as a number.
                         ' Bytes 0 and 2 give "02", which is 2 and is shown as "1.2".
                         RomVersion = Convert.ToInt32(ROMReader.ReadByte & ROMReader.ReadByte)
-                        ' Joined values at or above ERAR_END_ARCHIVE are divided by 10 before
-                        ' display.
-                        If RomVersion >= ERAR_END_ARCHIVE Then RomVersion = RomVersion / 10
+                        ' Joined values at or above 10 are divided by 10 before display.
+                        If RomVersion >= 10 Then RomVersion = RomVersion / 10
                         ndsData(DataGridView1.Columns("colVersion").Index) = "1." & RomVersion
 
                         ' The header and banner are read from the file only when this code and
@@ -182,7 +181,7 @@ Partial Public Class Form1
 
                         ' GameCode is refilled from the header buffer, so cached and freshly read
                         ' rows format the same bytes.
-                        Array.Copy(headerBuffer, ERAR_BAD_DATA, GameCode, 0, 4)
+                        Array.Copy(headerBuffer, 12, GameCode, 0, 4)
 
                         Dim rarGameCode As String = System.Text.Encoding.ASCII.GetString(GameCode)
 
@@ -215,7 +214,7 @@ Partial Public Class Form1
                             End Select
                         End If
                         ndsData(DataGridView1.Columns("colGameCode").Index) = rarGameCode
-                        CardSize = headerBuffer(ERAR_SMALL_BUF)
+                        CardSize = headerBuffer(20)
                         ndsData(DataGridView1.Columns("colFileName").Index) = fileObject.Name
 
                         ReDim TrimSizeA(3)
@@ -232,11 +231,11 @@ Partial Public Class Form1
                         ROMReader.Close()
 
                         ' "###.00MB" has no required integer digit, so sizes under 1 MB show as
-                        ' ".50MB". The card size is 2 raised to CardSize + ERAR_SMALL_BUF, divided
-                        ' by 8388608 (8 × 1048576).
+                        ' ".50MB". The card size is 2 raised to CardSize + 20, divided by 8388608
+                        ' (8 × 1048576).
                         ndsData(DataGridView1.Columns(colSize.Name).Index) = "Trimmed: " & Format(TrimSize / 1048576.0, "###.00MB") &
                             vbNewLine & "File: " & Format(fileObject.Length / 1048576.0, "###.00MB") &
-                            vbNewLine & "Card: " & Format((2 ^ (Convert.ToInt32(CardSize) + ERAR_SMALL_BUF)) / 8388608.0, "###.00MB")
+                            vbNewLine & "Card: " & Format((2 ^ (Convert.ToInt32(CardSize) + 20)) / 8388608.0, "###.00MB")
 
                         ' Removing mainDir leaves a path relative to the scanned folder, such as
                         ' "\Sub" for C:\Roms\Sub, or "" for files directly in it.
@@ -308,9 +307,9 @@ Partial Public Class Form1
                                         End If
                                     Loop
 
-                                    Array.Copy(zipRarHeader, ERAR_BAD_DATA, GameCode, 0, 4)
+                                    Array.Copy(zipRarHeader, 12, GameCode, 0, 4)
                                     RomVersion = Convert.ToInt32(zipRarHeader(30) & zipRarHeader(31))
-                                    If RomVersion >= ERAR_END_ARCHIVE Then RomVersion = RomVersion / 10
+                                    If RomVersion >= 10 Then RomVersion = RomVersion / 10
                                     zipData(DataGridView1.Columns("colVersion").Index) = "1." & RomVersion
 
                                     ReDim zipRarBanner(2112)
@@ -376,7 +375,7 @@ Partial Public Class Form1
                                     GameTitle = System.Text.Encoding.Unicode.GetString(TitleA).Replace(vbCr, vbCrLf).Replace(vbNullChar, "").Trim
                                     zipData(DataGridView1.Columns("colGameTitle").Index) = GameTitle
 
-                                    Array.Copy(zipRarHeader, ERAR_BAD_DATA, GameCode, 0, 4)
+                                    Array.Copy(zipRarHeader, 12, GameCode, 0, 4)
 
                                     Dim rarGameCode As String = System.Text.Encoding.ASCII.GetString(GameCode)
 
@@ -407,7 +406,7 @@ Partial Public Class Form1
                                         End Select
                                     End If
                                     zipData(DataGridView1.Columns("colGameCode").Index) = rarGameCode
-                                    CardSize = zipRarHeader(ERAR_SMALL_BUF)
+                                    CardSize = zipRarHeader(20)
                                     zipData(DataGridView1.Columns("colFileName").Index) = zipEntry.Name
 
                                     ReDim TrimSizeA(3)
@@ -419,7 +418,7 @@ Partial Public Class Form1
 
                                     zipData(DataGridView1.Columns(colSize.Name).Index) = "Trimmed: " & Format(TrimSize / 1048576.0, "###.00MB") &
                                     vbNewLine & "File: " & Format(zipEntry.Size / 1048576.0, "###.00MB") &
-                                    vbNewLine & "Card: " & Format((2 ^ (Convert.ToInt32(CardSize) + ERAR_SMALL_BUF)) / 8388608.0, "###.00MB")
+                                    vbNewLine & "Card: " & Format((2 ^ (Convert.ToInt32(CardSize) + 20)) / 8388608.0, "###.00MB")
 
                                     zipData(DataGridView1.Columns("colFolder").Index) = fileObject.DirectoryName.Replace(mainDir, "")
                                     zipData(DataGridView1.Columns("colZipRar").Index) = fileObject.Name
@@ -567,7 +566,7 @@ Partial Public Class Form1
 
                                                     ReDim rarRowData(DataGridView1.ColumnCount)
                                                     RomVersion = Convert.ToInt32(rarHeaderBytes(30) & rarHeaderBytes(31))
-                                                    If RomVersion >= ERAR_END_ARCHIVE Then RomVersion = RomVersion / 10
+                                                    If RomVersion >= 10 Then RomVersion = RomVersion / 10
                                                     rarRowData(DataGridView1.Columns("colVersion").Index) = "1." & RomVersion
 
                                                     Array.Copy(rarBannerBytes, 32, IconTile, 0, 512)
@@ -579,7 +578,7 @@ Partial Public Class Form1
                                                     GameTitle = System.Text.Encoding.Unicode.GetString(TitleA).Replace(vbCr, vbCrLf).Replace(vbNullChar, "").Trim
                                                     rarRowData(DataGridView1.Columns("colGameTitle").Index) = GameTitle
 
-                                                    Array.Copy(rarHeaderBytes, ERAR_BAD_DATA, GameCode, 0, 4)
+                                                    Array.Copy(rarHeaderBytes, 12, GameCode, 0, 4)
 
                                                     Dim rarGameCode As String = System.Text.Encoding.ASCII.GetString(GameCode)
 
@@ -610,7 +609,7 @@ Partial Public Class Form1
                                                         End Select
                                                     End If
                                                     rarRowData(DataGridView1.Columns("colGameCode").Index) = rarGameCode
-                                                    CardSize = rarHeaderBytes(ERAR_SMALL_BUF)
+                                                    CardSize = rarHeaderBytes(20)
                                                     rarRowData(DataGridView1.Columns("colFileName").Index) = rarFoundFile.FileName.Trim
 
                                                     ReDim TrimSizeA(3)
@@ -622,7 +621,7 @@ Partial Public Class Form1
 
                                                     rarRowData(DataGridView1.Columns(colSize.Name).Index) = "Trimmed: " & Format(TrimSize / 1048576.0, "###.00MB") &
                                                     vbNewLine & "File: " & Format(rarFoundFile.UnpSize / 1048576.0, "###.00MB") &
-                                                    vbNewLine & "Card: " & Format((2 ^ (Convert.ToInt32(CardSize) + ERAR_SMALL_BUF)) / 8388608.0, "###.00MB")
+                                                    vbNewLine & "Card: " & Format((2 ^ (Convert.ToInt32(CardSize) + 20)) / 8388608.0, "###.00MB")
 
                                                     rarRowData(DataGridView1.Columns("colFolder").Index) = fileObject.DirectoryName.Replace(mainDir, "")
                                                     rarRowData(DataGridView1.Columns("colZipRar").Index) = fileObject.Name

@@ -72,9 +72,9 @@ Partial Public Class Form1
         My.Settings.colCommentsVisible = colComments.Visible
         ' The order is saved as comma-separated DisplayIndex values listed in column-collection
         ' order. For example, "0,2,1" means column 1 is shown third and column 2 second. Columns
-        ' with an index above ERAR_NO_MEMORY are not recorded.
+        ' with an index above 11 are not recorded.
         Dim order As String = DataGridView1.Columns(0).DisplayIndex
-        For i As Integer = 1 To ERAR_NO_MEMORY
+        For i As Integer = 1 To 11
             order &= "," & DataGridView1.Columns(i).DisplayIndex
         Next
         My.Settings.columnOrder = order
