@@ -355,7 +355,7 @@ Partial Public Class Form1
                                                     Dim CallBackProc As RARCallBack = New RARCallBack(AddressOf RARCBReadCopy)
                                                     RARSetCallback(hArcData, CallBackProc, 0)
 
-                                                    RARCount = RARProcessFile(hArcData, 1, "", "")
+                                                    RARCount = RARProcessFile(hArcData, RAR_TEST, "", "")
                                                     GC.KeepAlive(CallBackProc)
                                                     ' Any return code other than success or 21 stops the
                                                     ' header scan.

@@ -481,9 +481,8 @@ Partial Public Class Form1
                         rarArchiveData.CmtBuf = Space(16384)
                         rarArchiveData.CmtBufSize = 16384
                         rarArchiveData.ArcName = fileObject.FullName
-                        ' Mode 0 opens the archive for listing. Mode 1, set below, opens it for
-                        ' extraction.
-                        rarArchiveData.OpenMode = 0
+                        ' The archive is opened for listing here, and for extraction below.
+                        rarArchiveData.OpenMode = FileOpenMode.RARModeFileList
 
                         rarEntryHandle = RAROpenArchiveEx(rarArchiveData)
                         If rarArchiveData.OpenResult <> 0 Then
@@ -511,10 +510,10 @@ Partial Public Class Form1
 
                                 rarEntries.Add(rarFile)
 
-                                ' Operation 0 skips the entry's data so the next RARReadHeaderEx
+                                ' RARSkip skips the entry's data so the next RARReadHeaderEx
                                 ' moves on to the following entry. This first pass only collects
                                 ' names and sizes.
-                                rarProcessResult = RARProcessFile(rarEntryHandle, 0, "", "")
+                                rarProcessResult = RARProcessFile(rarEntryHandle, FileOperation.RARSkip, "", "")
                                 rarStatus = RARReadHeaderEx(rarEntryHandle, rarHeadData)
                             Loop
 
@@ -528,7 +527,7 @@ Partial Public Class Form1
                                     ' unrar reads forward only, so for each game the archive is
                                     ' reopened in extract mode and its headers are walked until
                                     ' the name matches.
-                                    rarArchiveData.OpenMode = 1
+                                    rarArchiveData.OpenMode = FileOpenMode.RARModeExtract
                                     rarEntryHandle = RAROpenArchiveEx(rarArchiveData)
                                     If rarArchiveData.OpenResult = 0 Then
                                         rarStatus = RARReadHeaderEx(rarEntryHandle, rarHeadData)
@@ -550,12 +549,12 @@ Partial Public Class Form1
                                                 ' unrar calls back into it.
                                                 rarDelegateCallBack = New RARCallBack(AddressOf RARCBReadPeek)
                                                 RARSetCallback(rarEntryHandle, rarDelegateCallBack, 0)
-                                                ' Operation 1 tests the entry: it is decompressed
+                                                ' RAR_TEST tests the entry: it is decompressed
                                                 ' without being written to disk, so the data reaches
                                                 ' the program only through the callback. RARData,
                                                 ' RARHeader and RARBanner are reset just above so
                                                 ' bytes from the previous game are not carried over.
-                                                rarProcessResult = RARProcessFile(rarEntryHandle, 1, "", "")
+                                                rarProcessResult = RARProcessFile(rarEntryHandle, RAR_TEST, "", "")
                                                 GC.KeepAlive(rarDelegateCallBack)
 
                                                 ' Both 0 and 21 count as a usable read. Any other
@@ -645,7 +644,7 @@ Partial Public Class Form1
 
                                             End If
 
-                                            rarProcessResult = RARProcessFile(rarEntryHandle, 0, "", "")
+                                            rarProcessResult = RARProcessFile(rarEntryHandle, FileOperation.RARSkip, "", "")
                                             If rarProcessResult <> 0 Then
                                                 Exit Do
                                             Else
