@@ -244,7 +244,7 @@ Partial Public Class Form1
         End If
     End Sub
 
-    Private Sub ComboBox1_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles cboDSX.SelectedIndexChanged
+    Private Sub cboDSX_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles cboDSX.SelectedIndexChanged
 
         ' Nothing compares as 0 here, so this only checks that the list is not empty.
         If cboDSX.Items.Count <> Nothing Then

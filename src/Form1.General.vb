@@ -23,12 +23,12 @@ Partial Public Class Form1
             Dim QueueCount As Integer = 0
 
             ' Transfer.lst and temp are both resolved against the working directory.
-            Dim CopyQueue1 As String() = System.IO.File.ReadAllLines("Transfer.lst")
-            QueueCount = CopyQueue1.Length
+            Dim QueueLines As String() = System.IO.File.ReadAllLines("Transfer.lst")
+            QueueCount = QueueLines.Length
             QueuePos = -1
 
             If QueueCount > 0 Then
-                For Each Queued In CopyQueue1
+                For Each Queued In QueueLines
                     ' Fields are joined by "<#>". Splitting on "<" leaves "#>" at the start of
                     ' every part after the first, and Substring(2) strips it; part 0 has none.
                     ' "a<#>b<#>c" becomes "a", "b", "c". A field must not itself contain "<".
@@ -274,8 +274,8 @@ Partial Public Class Form1
                                 Dim RARArchiveDataEx As New RAROpenArchiveDataEx
                                 Dim RARHeaderDataEx As RARHeaderDataEx
                                 Dim FileEntry As New RAREntry
-                                Dim RARCount As Integer
-                                Dim RARPos As Integer
+                                Dim RARProcessResult As Integer
+                                Dim RARStatus As Integer
 
                                 ' CmtBufSize has to match the room reserved in CmtBuf, here 16,384
                                 ' characters.
@@ -293,12 +293,12 @@ Partial Public Class Form1
                                 RARHeaderDataEx = New RARHeaderDataEx
                                 RARHeaderDataEx.CmtBuf = Space(16384)
 
-                                RARPos = RARReadHeaderEx(hArcData, RARHeaderDataEx)
+                                RARStatus = RARReadHeaderEx(hArcData, RARHeaderDataEx)
                                 Dim RAREntries As New Collection
 
                                 ' Any nonzero return from RARReadHeaderEx ends the listing,
                                 ' including the end of the archive.
-                                Do While (RARPos = 0)
+                                Do While (RARStatus = 0)
 
                                     FileEntry.FileName = RARHeaderDataEx.FileName
                                     FileEntry.FileNameW = Encoding.Unicode.GetString(RARHeaderDataEx.FileNameW)
@@ -314,8 +314,8 @@ Partial Public Class Form1
                                     ' Each RARReadHeaderEx has to be followed by RARProcessFile
                                     ' before the next header can be read. The skip call moves on
                                     ' to the next entry.
-                                    RARCount = RARProcessFile(hArcData, FileOperation.RARSkip, "", "")
-                                    RARPos = RARReadHeaderEx(hArcData, RARHeaderDataEx)
+                                    RARProcessResult = RARProcessFile(hArcData, FileOperation.RARSkip, "", "")
+                                    RARStatus = RARReadHeaderEx(hArcData, RARHeaderDataEx)
 
                                 Loop
                                 ' The list-mode handle is closed before the archive is reopened in
@@ -333,8 +333,8 @@ Partial Public Class Form1
 
                                         If RARArchiveDataEx.OpenResult = 0 Then
 
-                                            RARPos = RARReadHeaderEx(hArcData, RARHeaderDataEx)
-                                            Do While (RARPos = 0)
+                                            RARStatus = RARReadHeaderEx(hArcData, RARHeaderDataEx)
+                                            Do While (RARStatus = 0)
 
                                                 If RARHeaderDataEx.FileName.Trim = RARFile.FileName Then
                                                     Dim RARFileTest As New RAREntry
@@ -355,19 +355,19 @@ Partial Public Class Form1
                                                     Dim CallBackProc As RARCallBack = New RARCallBack(AddressOf RARCBReadCopy)
                                                     RARSetCallback(hArcData, CallBackProc, 0)
 
-                                                    RARCount = RARProcessFile(hArcData, RAR_TEST, "", "")
+                                                    RARProcessResult = RARProcessFile(hArcData, RAR_TEST, "", "")
                                                     GC.KeepAlive(CallBackProc)
                                                     ' Any return code other than success or 21 stops the
                                                     ' header scan.
-                                                    If RARCount = FileErrors.ERAR_SUCCESS Or RARCount = 21 Then
+                                                    If RARProcessResult = FileErrors.ERAR_SUCCESS Or RARProcessResult = 21 Then
 
                                                     Else
                                                         Exit Do
                                                     End If
                                                 End If
-                                                RARCount = RARProcessFile(hArcData, FileOperation.RARSkip, "", "")
-                                                If RARCount <> 0 Then Exit Do
-                                                RARPos = RARReadHeaderEx(hArcData, RARHeaderDataEx)
+                                                RARProcessResult = RARProcessFile(hArcData, FileOperation.RARSkip, "", "")
+                                                If RARProcessResult <> 0 Then Exit Do
+                                                RARStatus = RARReadHeaderEx(hArcData, RARHeaderDataEx)
 
                                             Loop
                                             RARCloseArchive(hArcData)
@@ -523,7 +523,7 @@ Partial Public Class Form1
 
                     End If
 
-                    ' The file is read again, not taken from CopyQueue1, so lines changed during
+                    ' The file is read again, not taken from QueueLines, so lines changed during
                     ' the copy are kept. Replace swaps every occurrence of the original text, so
                     ' identical lines are all marked at once. Only fields 0 to 9 are written back,
                     ' followed by 100.
@@ -536,18 +536,18 @@ Partial Public Class Form1
 
             End If
 
-            Dim CopyQueue4 As String() = System.IO.File.ReadAllLines("Transfer.lst")
+            Dim CheckLines As String() = System.IO.File.ReadAllLines("Transfer.lst")
             ' Another pass runs only if some line still lacks 100 in field 10.
             RunLoop = False
 
-            For Each Queued In CopyQueue4
-                Dim QueueSplit1() As String = Queued.Split("<")
-                For i As Integer = 1 To QueueSplit1.Length - 1 Step 1
-                    QueueSplit1(i) = QueueSplit1(i).Substring(2)
+            For Each Queued In CheckLines
+                Dim CheckFields() As String = Queued.Split("<")
+                For i As Integer = 1 To CheckFields.Length - 1 Step 1
+                    CheckFields(i) = CheckFields(i).Substring(2)
 
                 Next
 
-                If QueueSplit1(10) <> 100 Then
+                If CheckFields(10) <> 100 Then
                     RunLoop = True
                 End If
 

@@ -23,7 +23,7 @@ Partial Public Class Form1
         Dim zipBuffer(), zipRarHeader(), zipRarBanner() As Byte
         Dim zipStreamPos As Long
 
-        Dim rarBuffer, headerBuffer As Byte()
+        Dim bannerBuffer, headerBuffer As Byte()
         Dim rarHeaderBytes, rarBannerBytes As Byte()
         Dim ndsData(), zipData(), rarRowData() As Object
 
@@ -50,40 +50,38 @@ Partial Public Class Form1
         ' status line, 2 a finished row array. 100 is sent once the loop ends.
         bwRefreshROMs.ReportProgress(1, "Loading list of files...")
 
-        Dim dirinfo1 As New IO.DirectoryInfo(mainDir)
-        Dim fileList1() As IO.FileInfo = dirinfo1.GetFiles("*.nds", IIf(chkSubFolders.Checked, IO.SearchOption.AllDirectories, IO.SearchOption.TopDirectoryOnly))
+        Dim romDir As New IO.DirectoryInfo(mainDir)
+        Dim ndsFiles() As IO.FileInfo = romDir.GetFiles("*.nds", IIf(chkSubFolders.Checked, IO.SearchOption.AllDirectories, IO.SearchOption.TopDirectoryOnly))
         If bwRefreshROMs.CancellationPending Then
             Exit Sub
         End If
 
-        Dim dirinfo2 As New IO.DirectoryInfo(mainDir)
-        Dim fileList3() As IO.FileInfo = dirinfo2.GetFiles("*.zip", IIf(chkSubFolders.Checked, IO.SearchOption.AllDirectories, IO.SearchOption.TopDirectoryOnly))
+        Dim zipFiles() As IO.FileInfo = romDir.GetFiles("*.zip", IIf(chkSubFolders.Checked, IO.SearchOption.AllDirectories, IO.SearchOption.TopDirectoryOnly))
         If bwRefreshROMs.CancellationPending Then
             Exit Sub
         End If
 
-        Dim dirinfo3 As New IO.DirectoryInfo(mainDir)
-        Dim fileList2() As IO.FileInfo = dirinfo3.GetFiles("*.rar", IIf(chkSubFolders.Checked, IO.SearchOption.AllDirectories, IO.SearchOption.TopDirectoryOnly))
+        Dim rarFiles() As IO.FileInfo = romDir.GetFiles("*.rar", IIf(chkSubFolders.Checked, IO.SearchOption.AllDirectories, IO.SearchOption.TopDirectoryOnly))
         If bwRefreshROMs.CancellationPending Then
             Exit Sub
         End If
 
         ' The three lists are merged so progress counts every file, .nds first, then .zip, then
         ' .rar. With no matches fileLength is 0 and the loop never divides by it.
-        Dim fileLength As Integer = fileList1.Length + fileList3.Length + fileList2.Length
+        Dim fileLength As Integer = ndsFiles.Length + zipFiles.Length + rarFiles.Length
         Dim fileList(fileLength - 1) As FileInfo
 
-        fileList1.CopyTo(fileList, 0)
+        ndsFiles.CopyTo(fileList, 0)
         If bwRefreshROMs.CancellationPending Then
             Exit Sub
         End If
 
-        fileList3.CopyTo(fileList, fileList1.Length)
+        zipFiles.CopyTo(fileList, ndsFiles.Length)
         If bwRefreshROMs.CancellationPending Then
             Exit Sub
         End If
 
-        fileList2.CopyTo(fileList, fileList1.Length + fileList3.Length)
+        rarFiles.CopyTo(fileList, ndsFiles.Length + zipFiles.Length)
         If bwRefreshROMs.CancellationPending Then
             Exit Sub
         End If
@@ -118,7 +116,7 @@ Partial Public Class Form1
                         ROMReader = fileObject.OpenRead
 
                         ReDim headerBuffer(510)
-                        ReDim rarBuffer(2111)
+                        ReDim bannerBuffer(2111)
 
                         ROMReader.Position = 12
                         ROMReader.Read(GameCode, 0, 4)
@@ -152,28 +150,28 @@ Partial Public Class Form1
                             BannerOffset = Convert.ToInt64(BannerOffsetA(3) & BannerOffsetA(2) & BannerOffsetA(1) & BannerOffsetA(0), 16)
 
                             ROMReader.Position = BannerOffset
-                            ROMReader.Read(rarBuffer, 0, rarBuffer.Length)
+                            ROMReader.Read(bannerBuffer, 0, bannerBuffer.Length)
 
                             ' In the cached branch the reader stays open here, and the Close
                             ' further down covers that case.
                             ROMReader.Close()
 
-                            AppendDB(System.Text.Encoding.ASCII.GetString(GameCode), RomVersion, headerBuffer, rarBuffer)
+                            AppendDB(System.Text.Encoding.ASCII.GetString(GameCode), RomVersion, headerBuffer, bannerBuffer)
                         Else
                             headerBuffer = GetHeaderDB(System.Text.Encoding.ASCII.GetString(GameCode), RomVersion)
-                            rarBuffer = GetBannerDB(System.Text.Encoding.ASCII.GetString(GameCode), RomVersion)
+                            bannerBuffer = GetBannerDB(System.Text.Encoding.ASCII.GetString(GameCode), RomVersion)
                         End If
 
 
                         ' Banner layout used here: 512 bytes of icon tiles from offset 32, a
                         ' 32-byte palette from 544, and a 256-byte title from 832, all within the
                         ' 2112-byte banner.
-                        Array.Copy(rarBuffer, 32, IconTile, 0, 512)
-                        Array.Copy(rarBuffer, 544, IconPalette, 0, 32)
+                        Array.Copy(bannerBuffer, 32, IconTile, 0, 512)
+                        Array.Copy(bannerBuffer, 544, IconPalette, 0, 32)
                         GameIcon = GetIcon(IconTile, IconPalette)
                         ndsData(DataGridView1.Columns("colGameIcon").Index) = GameIcon
 
-                        Array.Copy(rarBuffer, 832, TitleA, 0, 256)
+                        Array.Copy(bannerBuffer, 832, TitleA, 0, 256)
                         ' The title is UTF-16LE, so 256 bytes hold up to 128 characters. Null
                         ' padding is removed and each CR becomes CRLF.
                         GameTitle = System.Text.Encoding.Unicode.GetString(TitleA).Replace(vbCr, vbCrLf).Replace(vbNullChar, "").Trim
@@ -183,37 +181,37 @@ Partial Public Class Form1
                         ' rows format the same bytes.
                         Array.Copy(headerBuffer, 12, GameCode, 0, 4)
 
-                        Dim rarGameCode As String = System.Text.Encoding.ASCII.GetString(GameCode)
+                        Dim strCode As String = System.Text.Encoding.ASCII.GetString(GameCode)
 
                         ' The fourth character picks the region suffix. Any letter not listed
                         ' leaves the bare four-character code.
-                        If rarGameCode.Length = 4 Then
-                            Select Case rarGameCode.Chars(3)
+                        If strCode.Length = 4 Then
+                            Select Case strCode.Chars(3)
                                 Case "J"
-                                    rarGameCode = "NTR-" & rarGameCode & "-JPN"
+                                    strCode = "NTR-" & strCode & "-JPN"
                                 Case "E"
-                                    rarGameCode = "NTR-" & rarGameCode & "-USA"
+                                    strCode = "NTR-" & strCode & "-USA"
                                 Case "P"
-                                    rarGameCode = "NTR-" & rarGameCode & "-EUR"
+                                    strCode = "NTR-" & strCode & "-EUR"
                                 Case "D"
-                                    rarGameCode = "NTR-" & rarGameCode & "-NOE"
+                                    strCode = "NTR-" & strCode & "-NOE"
                                 Case "F"
-                                    rarGameCode = "NTR-" & rarGameCode & "-NOE"
+                                    strCode = "NTR-" & strCode & "-NOE"
                                 Case "I"
-                                    rarGameCode = "NTR-" & rarGameCode & "-ITA"
+                                    strCode = "NTR-" & strCode & "-ITA"
                                 Case "S"
-                                    rarGameCode = "NTR-" & rarGameCode & "-SPA"
+                                    strCode = "NTR-" & strCode & "-SPA"
                                 Case "H"
-                                    rarGameCode = "NTR-" & rarGameCode & "-HOL"
+                                    strCode = "NTR-" & strCode & "-HOL"
                                 Case "K"
-                                    rarGameCode = "NTR-" & rarGameCode & "-KOR"
+                                    strCode = "NTR-" & strCode & "-KOR"
                                 Case "X"
-                                    rarGameCode = "NTR-" & rarGameCode & "-EUU"
+                                    strCode = "NTR-" & strCode & "-EUU"
                                 Case "Y"
-                                    rarGameCode = "NTR-" & rarGameCode & "-EUU"
+                                    strCode = "NTR-" & strCode & "-EUU"
                             End Select
                         End If
-                        ndsData(DataGridView1.Columns("colGameCode").Index) = rarGameCode
+                        ndsData(DataGridView1.Columns("colGameCode").Index) = strCode
                         CardSize = headerBuffer(20)
                         ndsData(DataGridView1.Columns("colFileName").Index) = fileObject.Name
 
@@ -377,35 +375,35 @@ Partial Public Class Form1
 
                                     Array.Copy(zipRarHeader, 12, GameCode, 0, 4)
 
-                                    Dim rarGameCode As String = System.Text.Encoding.ASCII.GetString(GameCode)
+                                    Dim strCode As String = System.Text.Encoding.ASCII.GetString(GameCode)
 
-                                    If rarGameCode.Length = 4 Then
-                                        Select Case rarGameCode.Chars(3)
+                                    If strCode.Length = 4 Then
+                                        Select Case strCode.Chars(3)
                                             Case "J"
-                                                rarGameCode = "NTR-" & rarGameCode & "-JPN"
+                                                strCode = "NTR-" & strCode & "-JPN"
                                             Case "E"
-                                                rarGameCode = "NTR-" & rarGameCode & "-USA"
+                                                strCode = "NTR-" & strCode & "-USA"
                                             Case "P"
-                                                rarGameCode = "NTR-" & rarGameCode & "-EUR"
+                                                strCode = "NTR-" & strCode & "-EUR"
                                             Case "D"
-                                                rarGameCode = "NTR-" & rarGameCode & "-NOE"
+                                                strCode = "NTR-" & strCode & "-NOE"
                                             Case "F"
-                                                rarGameCode = "NTR-" & rarGameCode & "-NOE"
+                                                strCode = "NTR-" & strCode & "-NOE"
                                             Case "I"
-                                                rarGameCode = "NTR-" & rarGameCode & "-ITA"
+                                                strCode = "NTR-" & strCode & "-ITA"
                                             Case "S"
-                                                rarGameCode = "NTR-" & rarGameCode & "-SPA"
+                                                strCode = "NTR-" & strCode & "-SPA"
                                             Case "H"
-                                                rarGameCode = "NTR-" & rarGameCode & "-HOL"
+                                                strCode = "NTR-" & strCode & "-HOL"
                                             Case "K"
-                                                rarGameCode = "NTR-" & rarGameCode & "-KOR"
+                                                strCode = "NTR-" & strCode & "-KOR"
                                             Case "X"
-                                                rarGameCode = "NTR-" & rarGameCode & "-EUU"
+                                                strCode = "NTR-" & strCode & "-EUU"
                                             Case "Y"
-                                                rarGameCode = "NTR-" & rarGameCode & "-EUU"
+                                                strCode = "NTR-" & strCode & "-EUU"
                                         End Select
                                     End If
-                                    zipData(DataGridView1.Columns("colGameCode").Index) = rarGameCode
+                                    zipData(DataGridView1.Columns("colGameCode").Index) = strCode
                                     CardSize = zipRarHeader(20)
                                     zipData(DataGridView1.Columns("colFileName").Index) = zipEntry.Name
 
@@ -579,35 +577,35 @@ Partial Public Class Form1
 
                                                     Array.Copy(rarHeaderBytes, 12, GameCode, 0, 4)
 
-                                                    Dim rarGameCode As String = System.Text.Encoding.ASCII.GetString(GameCode)
+                                                    Dim strCode As String = System.Text.Encoding.ASCII.GetString(GameCode)
 
-                                                    If rarGameCode.Length = 4 Then
-                                                        Select Case rarGameCode.Chars(3)
+                                                    If strCode.Length = 4 Then
+                                                        Select Case strCode.Chars(3)
                                                             Case "J"
-                                                                rarGameCode = "NTR-" & rarGameCode & "-JPN"
+                                                                strCode = "NTR-" & strCode & "-JPN"
                                                             Case "E"
-                                                                rarGameCode = "NTR-" & rarGameCode & "-USA"
+                                                                strCode = "NTR-" & strCode & "-USA"
                                                             Case "P"
-                                                                rarGameCode = "NTR-" & rarGameCode & "-EUR"
+                                                                strCode = "NTR-" & strCode & "-EUR"
                                                             Case "D"
-                                                                rarGameCode = "NTR-" & rarGameCode & "-NOE"
+                                                                strCode = "NTR-" & strCode & "-NOE"
                                                             Case "F"
-                                                                rarGameCode = "NTR-" & rarGameCode & "-NOE"
+                                                                strCode = "NTR-" & strCode & "-NOE"
                                                             Case "I"
-                                                                rarGameCode = "NTR-" & rarGameCode & "-ITA"
+                                                                strCode = "NTR-" & strCode & "-ITA"
                                                             Case "S"
-                                                                rarGameCode = "NTR-" & rarGameCode & "-SPA"
+                                                                strCode = "NTR-" & strCode & "-SPA"
                                                             Case "H"
-                                                                rarGameCode = "NTR-" & rarGameCode & "-HOL"
+                                                                strCode = "NTR-" & strCode & "-HOL"
                                                             Case "K"
-                                                                rarGameCode = "NTR-" & rarGameCode & "-KOR"
+                                                                strCode = "NTR-" & strCode & "-KOR"
                                                             Case "X"
-                                                                rarGameCode = "NTR-" & rarGameCode & "-EUU"
+                                                                strCode = "NTR-" & strCode & "-EUU"
                                                             Case "Y"
-                                                                rarGameCode = "NTR-" & rarGameCode & "-EUU"
+                                                                strCode = "NTR-" & strCode & "-EUU"
                                                         End Select
                                                     End If
-                                                    rarRowData(DataGridView1.Columns("colGameCode").Index) = rarGameCode
+                                                    rarRowData(DataGridView1.Columns("colGameCode").Index) = strCode
                                                     CardSize = rarHeaderBytes(20)
                                                     rarRowData(DataGridView1.Columns("colFileName").Index) = rarFoundFile.FileName.Trim
 

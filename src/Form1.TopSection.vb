@@ -8,7 +8,7 @@ Partial Public Class Form1
 
 #Region "Top SECTION"
 
-    Private Sub Button1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnBrowse.Click
+    Private Sub btnBrowse_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnBrowse.Click
         ' Seeding the dialog with the current path lets a cancelled dialog leave the text
         ' unchanged. Setting the text also fires TextChanged, which updates the refresh button.
         fbdRomFolder.SelectedPath = txtROMPath.Text
