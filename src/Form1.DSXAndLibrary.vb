@@ -141,7 +141,7 @@ Partial Public Class Form1
                         ReDim BannerOffsetA(3)
                         For intI As Integer = 0 To 3
                             BannerOffsetA(intI) = Hex(Header(intI + &H68))
-                            If BannerOffsetA(intI).Length = "1" Then
+                            If BannerOffsetA(intI).Length = 1 Then
                                 BannerOffsetA(intI) = "0" & BannerOffsetA(intI)
                             End If
                         Next
@@ -212,7 +212,7 @@ Partial Public Class Form1
                     ReDim TrimSizeA(3)
                     For intI As Integer = 0 To 3
                         TrimSizeA(intI) = Hex(Header(&H80 + intI))
-                        If TrimSizeA(intI).Length = "1" Then
+                        If TrimSizeA(intI).Length = 1 Then
                             TrimSizeA(intI) = "0" & TrimSizeA(intI)
                         End If
                     Next
@@ -246,10 +246,8 @@ Partial Public Class Form1
 
     Private Sub cboDSX_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles cboDSX.SelectedIndexChanged
 
-        ' Nothing compares as 0 here, so this only checks that the list is not empty.
-        If cboDSX.Items.Count <> Nothing Then
+        If cboDSX.Items.Count > 0 Then
             Dim drive As DriveInfo
-            Dim intSelected As Int32 = 0
             DriveLetter = Nothing
             For Each drive In My.Computer.FileSystem.Drives
                 Try
@@ -313,7 +311,7 @@ Partial Public Class Form1
 
                 Try
                     Dim ConnectionChecker As New DriveInfo(DriveLetter)
-                    If ConnectionChecker.AvailableFreeSpace = Nothing Then
+                    If ConnectionChecker.AvailableFreeSpace = 0 Then
                         MsgBox("Cannot connect to DS-X.")
                     Else
                         MsgBox("Insufficient disk space.")

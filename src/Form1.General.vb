@@ -108,12 +108,9 @@ Partial Public Class Form1
                             ' without the entry has no temp to copy and ends in the error handler.
                             If File.Exists("temp") Then File.Delete("temp")
 
-                            If CopyQueue(2).ToString.ToLower.EndsWith(".zip") Then
+                            If CopyQueue(2).ToLower.EndsWith(".zip") Then
 
                                 'ZIP file handling
-
-                                Dim ZipTool As New FastZip()
-                                ZipTool.CreateEmptyDirectories = False
 
                                 bwCopyDSX.ReportProgress(1, "Opening")
                                 ZipRead = New ZipInputStream(File.OpenRead(CopyQueue(2)))
@@ -267,7 +264,7 @@ Partial Public Class Form1
                                 Catch ex As Exception
                                 End Try
 
-                            ElseIf CopyQueue(2).ToString.ToLower.EndsWith(".rar") AndAlso RARGetDllVersion() <> -1 Then
+                            ElseIf CopyQueue(2).ToLower.EndsWith(".rar") AndAlso RARGetDllVersion() <> -1 Then
 
                                 'RAR file handling
 
@@ -337,13 +334,6 @@ Partial Public Class Form1
                                             Do While (RARStatus = 0)
 
                                                 If RARHeaderDataEx.FileName.Trim = RARFile.FileName Then
-                                                    Dim RARFileTest As New RAREntry
-                                                    RARFileTest.FileName = RARHeaderDataEx.FileName
-                                                    RARFileTest.FileNameW = Encoding.Unicode.GetString(RARHeaderDataEx.FileNameW)
-                                                    RARFileTest.PackSize = IIf(RARHeaderDataEx.PackSize >= 0, RARHeaderDataEx.PackSize, RARHeaderDataEx.PackSize + 4294967296) + (CLng(RARHeaderDataEx.PackSizeHigh) << 32)
-                                                    RARFileTest.UnpSize = IIf(RARHeaderDataEx.UnpSize >= 0, RARHeaderDataEx.UnpSize, RARHeaderDataEx.UnpSize + 4294967296) + (CLng(RARHeaderDataEx.UnpSizeHigh) << 32)
-                                                    RARFileTest.FileCRC = RARHeaderDataEx.FileCRC
-
                                                     If File.Exists("temp") Then File.Delete("temp")
                                                     ' Set before extraction, so the field holds this
                                                     ' entry's full size while RARProcessFile runs the
@@ -542,7 +532,7 @@ Partial Public Class Form1
 
             For Each Queued In CheckLines
                 Dim CheckFields() As String = Queued.Split("<")
-                For i As Integer = 1 To CheckFields.Length - 1 Step 1
+                For i As Integer = 1 To CheckFields.Length - 1
                     CheckFields(i) = CheckFields(i).Substring(2)
 
                 Next

@@ -17,7 +17,6 @@ Partial Public Class Form1
         Dim rarEntry As RAREntry
         Dim zipStream As ZipInputStream
         Dim zipEntry As ZipEntry
-        Dim fastZip As FastZip
 
         Dim zipBytesRead As Integer
         Dim zipBuffer(), zipRarHeader(), zipRarBanner() As Byte
@@ -142,7 +141,7 @@ Partial Public Class Form1
                                 ' Hex drops leading zeros, so each byte is padded to two digits
                                 ' before the join. Without this, bytes 05 01 00 00 would join as
                                 ' "0015" (0x15) instead of "00000105" (0x105).
-                                If BannerOffsetA(i).Length = "1" Then BannerOffsetA(i) = "0" & BannerOffsetA(i)
+                                If BannerOffsetA(i).Length = 1 Then BannerOffsetA(i) = "0" & BannerOffsetA(i)
                             Next
                             ' The bytes are joined from highest to lowest, so the four bytes at
                             ' 104 are read as a little-endian value. Example: 00 E8 3B 00 gives
@@ -218,7 +217,7 @@ Partial Public Class Form1
                         ReDim TrimSizeA(3)
                         For i As Integer = 0 To 3
                             TrimSizeA(i) = Hex(headerBuffer(128 + i))
-                            If TrimSizeA(i).Length = "1" Then TrimSizeA(i) = "0" & TrimSizeA(i)
+                            If TrimSizeA(i).Length = 1 Then TrimSizeA(i) = "0" & TrimSizeA(i)
                         Next
                         ' Bytes 128 to 131 form a little-endian size, and 186 is added. Example:
                         ' 00 00 40 00 gives 0x400000 = 4194304, plus 186 is 4194490, shown as
@@ -266,8 +265,6 @@ Partial Public Class Form1
                             Exit Sub
                         End If
 
-                        fastZip = New FastZip()
-                        fastZip.CreateEmptyDirectories = False
                         zipStream = New ZipInputStream(fileObject.OpenRead())
                         ' A stream that cannot give a first entry adds no rows, and the scan
                         ' continues with the next file.
@@ -315,7 +312,7 @@ Partial Public Class Form1
                                         ReDim BannerOffsetA(3)
                                         For i As Integer = 0 To 3
                                             BannerOffsetA(i) = Hex(zipRarHeader(104 + i))
-                                            If BannerOffsetA(i).Length = "1" Then BannerOffsetA(i) = "0" & BannerOffsetA(i)
+                                            If BannerOffsetA(i).Length = 1 Then BannerOffsetA(i) = "0" & BannerOffsetA(i)
                                         Next
                                         BannerOffset = Convert.ToInt64(BannerOffsetA(3) & BannerOffsetA(2) & BannerOffsetA(1) & BannerOffsetA(0), 16)
 
@@ -410,7 +407,7 @@ Partial Public Class Form1
                                     ReDim TrimSizeA(3)
                                     For i As Integer = 0 To 3
                                         TrimSizeA(i) = Hex(zipRarHeader(128 + i))
-                                        If TrimSizeA(i).Length = "1" Then TrimSizeA(i) = "0" & TrimSizeA(i)
+                                        If TrimSizeA(i).Length = 1 Then TrimSizeA(i) = "0" & TrimSizeA(i)
                                     Next
                                     TrimSize = Convert.ToInt64(TrimSizeA(3) & TrimSizeA(2) & TrimSizeA(1) & TrimSizeA(0), 16) + 186
 
@@ -612,7 +609,7 @@ Partial Public Class Form1
                                                     ReDim TrimSizeA(3)
                                                     For i As Integer = 0 To 3
                                                         TrimSizeA(i) = Hex(rarHeaderBytes(128 + i))
-                                                        If TrimSizeA(i).Length = "1" Then TrimSizeA(i) = "0" & TrimSizeA(i)
+                                                        If TrimSizeA(i).Length = 1 Then TrimSizeA(i) = "0" & TrimSizeA(i)
                                                     Next
                                                     TrimSize = Convert.ToInt64(TrimSizeA(3) & TrimSizeA(2) & TrimSizeA(1) & TrimSizeA(0), 16) + 186
 
