@@ -48,8 +48,8 @@ Partial Public Class Form1
                     ' 100 marks the line done.
                     If CopyQueue(10) <> 100 Then
 
-                        Dim DSXFS As FileStream = Nothing
-                        Dim PCFS As FileStream = Nothing
+                        Dim ReadFS As FileStream = Nothing
+                        Dim WriteFS As FileStream = Nothing
                         Dim ZipRead As ZipInputStream = Nothing
 
                         Try
@@ -59,11 +59,11 @@ Partial Public Class Form1
                             ' next run.
                             If bwCopyDSX.CancellationPending = True Then
                                 Try
-                                    DSXFS.Close()
+                                    ReadFS.Close()
                                 Catch ex As Exception
                                 End Try
                                 Try
-                                    PCFS.Close()
+                                    WriteFS.Close()
                                 Catch ex As Exception
                                 End Try
                                 Exit Sub
@@ -94,11 +94,11 @@ Partial Public Class Form1
 
                             If bwCopyDSX.CancellationPending = True Then
                                 Try
-                                    DSXFS.Close()
+                                    ReadFS.Close()
                                 Catch ex As Exception
                                 End Try
                                 Try
-                                    PCFS.Close()
+                                    WriteFS.Close()
                                 Catch ex As Exception
                                 End Try
                                 Exit Sub
@@ -121,11 +121,11 @@ Partial Public Class Form1
                                 While ZipItem IsNot Nothing
                                     If bwCopyDSX.CancellationPending = True Then
                                         Try
-                                            DSXFS.Close()
+                                            ReadFS.Close()
                                         Catch ex As Exception
                                         End Try
                                         Try
-                                            PCFS.Close()
+                                            WriteFS.Close()
                                         Catch ex As Exception
                                         End Try
                                         Try
@@ -144,21 +144,21 @@ Partial Public Class Form1
                                             ' the working directory, then copied to the device in
                                             ' a second pass.
                                             If File.Exists("temp") Then File.Delete("temp")
-                                            PCFS = File.Open("temp", FileMode.CreateNew, FileAccess.Write, FileShare.Read)
+                                            WriteFS = File.Open("temp", FileMode.CreateNew, FileAccess.Write, FileShare.Read)
                                             bwCopyDSX.ReportProgress(0, 0)
                                             sizeRead = 1048575
                                             Buffer = New Byte(1048575) {}
                                             ' Writing continues until temp holds field 3 bytes,
                                             ' the full unpacked size. A zero-byte read ends the
                                             ' entry early.
-                                            While PCFS.Position < CopyQueue(3)
+                                            While WriteFS.Position < CopyQueue(3)
                                                 If bwCopyDSX.CancellationPending = True Then
                                                     Try
-                                                        DSXFS.Close()
+                                                        ReadFS.Close()
                                                     Catch ex As Exception
                                                     End Try
                                                     Try
-                                                        PCFS.Close()
+                                                        WriteFS.Close()
                                                     Catch ex As Exception
                                                     End Try
                                                     Try
@@ -172,13 +172,13 @@ Partial Public Class Form1
                                                 If sizeRead <= 0 Then
                                                     Exit While
                                                 End If
-                                                PCFS.Write(Buffer, 0, sizeRead)
+                                                WriteFS.Write(Buffer, 0, sizeRead)
                                                 ' Percent written so far: 524,288 of 2,097,152 bytes
                                                 ' reports 25.
-                                                bwCopyDSX.ReportProgress(0, (PCFS.Position / CopyQueue(3)) * 100)
+                                                bwCopyDSX.ReportProgress(0, (WriteFS.Position / CopyQueue(3)) * 100)
                                                 bwCopyDSX.ReportProgress(1, "Extracting")
                                             End While
-                                            PCFS.Close()
+                                            WriteFS.Close()
                                         End If
                                     End If
                                     If FileFound = True Then Exit While
@@ -192,21 +192,21 @@ Partial Public Class Form1
 
                                 If bwCopyDSX.CancellationPending = True Then
                                     Try
-                                        DSXFS.Close()
+                                        ReadFS.Close()
                                     Catch ex As Exception
                                     End Try
                                     Try
-                                        PCFS.Close()
+                                        WriteFS.Close()
                                     Catch ex As Exception
                                     End Try
                                     Exit Sub
                                 End If
 
-                                ' From here, DSXFS reads the temp file and PCFS writes the device
+                                ' From here, ReadFS reads the temp file and WriteFS writes the device
                                 ' copy.
-                                DSXFS = File.Open("temp", FileMode.Open, FileAccess.Read, FileShare.Read)
+                                ReadFS = File.Open("temp", FileMode.Open, FileAccess.Read, FileShare.Read)
 
-                                PCFS = File.Open(AppsTarget, FileMode.CreateNew, FileAccess.Write, FileShare.Read)
+                                WriteFS = File.Open(AppsTarget, FileMode.CreateNew, FileAccess.Write, FileShare.Read)
 
                                 bwCopyDSX.ReportProgress(0, 0)
 
@@ -217,15 +217,15 @@ Partial Public Class Form1
                                 ' the conversion and the entry goes to the error handler.
                                 Dim StopLength As Integer = IIf(chkTrimonCopy.Checked = True, CopyQueue(4), CopyQueue(3))
 
-                                While DSXFS.Position < StopLength
+                                While ReadFS.Position < StopLength
 
                                     If bwCopyDSX.CancellationPending = True Then
                                         Try
-                                            DSXFS.Close()
+                                            ReadFS.Close()
                                         Catch ex As Exception
                                         End Try
                                         Try
-                                            PCFS.Close()
+                                            WriteFS.Close()
                                         Catch ex As Exception
                                         End Try
                                         Exit Sub
@@ -236,19 +236,19 @@ Partial Public Class Form1
                                     ' so the copy equals the source.
                                     ReDim Buffer(Buffer.Length - 1)
 
-                                    sizeRead = DSXFS.Read(Buffer, 0, Buffer.Length)
+                                    sizeRead = ReadFS.Read(Buffer, 0, Buffer.Length)
 
                                     ' When trimming, the block that crosses StopLength is cut
                                     ' short. With StopLength 5,000,000 and 4,194,304 bytes already
                                     ' written, KeepSize is 805,696.
-                                    If chkTrimonCopy.Checked = True AndAlso PCFS.Position + Buffer.Length > StopLength Then
-                                        Dim KeepSize As Integer = StopLength - PCFS.Position
-                                        PCFS.Write(Buffer, 0, KeepSize)
+                                    If chkTrimonCopy.Checked = True AndAlso WriteFS.Position + Buffer.Length > StopLength Then
+                                        Dim KeepSize As Integer = StopLength - WriteFS.Position
+                                        WriteFS.Write(Buffer, 0, KeepSize)
                                     Else
-                                        PCFS.Write(Buffer, 0, sizeRead)
+                                        WriteFS.Write(Buffer, 0, sizeRead)
                                     End If
 
-                                    bwCopyDSX.ReportProgress(0, (DSXFS.Position / StopLength) * 100)
+                                    bwCopyDSX.ReportProgress(0, (ReadFS.Position / StopLength) * 100)
                                     bwCopyDSX.ReportProgress(1, "Copying")
 
                                 End While
@@ -256,11 +256,11 @@ Partial Public Class Form1
                                 bwCopyDSX.ReportProgress(0, 0)
 
                                 Try
-                                    DSXFS.Close()
+                                    ReadFS.Close()
                                 Catch ex As Exception
                                 End Try
                                 Try
-                                    PCFS.Close()
+                                    WriteFS.Close()
                                 Catch ex As Exception
                                 End Try
 
@@ -369,9 +369,9 @@ Partial Public Class Form1
 
                                 ' This is opened whether or not an entry matched. When no temp
                                 ' file exists, it throws and the entry ends in the error handler.
-                                DSXFS = File.Open("temp", FileMode.Open, FileAccess.Read, FileShare.Read)
+                                ReadFS = File.Open("temp", FileMode.Open, FileAccess.Read, FileShare.Read)
 
-                                PCFS = File.Open(AppsTarget, FileMode.CreateNew, FileAccess.Write, FileShare.Read)
+                                WriteFS = File.Open(AppsTarget, FileMode.CreateNew, FileAccess.Write, FileShare.Read)
 
                                 bwCopyDSX.ReportProgress(0, 0)
 
@@ -380,15 +380,15 @@ Partial Public Class Form1
 
                                 Dim StopLength As Integer = IIf(chkTrimonCopy.Checked = True, CopyQueue(4), CopyQueue(3))
 
-                                While DSXFS.Position < StopLength
+                                While ReadFS.Position < StopLength
 
                                     If bwCopyDSX.CancellationPending = True Then
                                         Try
-                                            DSXFS.Close()
+                                            ReadFS.Close()
                                         Catch ex As Exception
                                         End Try
                                         Try
-                                            PCFS.Close()
+                                            WriteFS.Close()
                                         Catch ex As Exception
                                         End Try
                                         Exit Sub
@@ -396,16 +396,16 @@ Partial Public Class Form1
 
                                     ReDim Buffer(Buffer.Length - 1)
 
-                                    Dim sizeRead As Integer = DSXFS.Read(Buffer, 0, Buffer.Length)
+                                    Dim sizeRead As Integer = ReadFS.Read(Buffer, 0, Buffer.Length)
 
-                                    If chkTrimonCopy.Checked = True AndAlso PCFS.Position + Buffer.Length > StopLength Then
-                                        Dim KeepSize As Integer = StopLength - PCFS.Position
-                                        PCFS.Write(Buffer, 0, KeepSize)
+                                    If chkTrimonCopy.Checked = True AndAlso WriteFS.Position + Buffer.Length > StopLength Then
+                                        Dim KeepSize As Integer = StopLength - WriteFS.Position
+                                        WriteFS.Write(Buffer, 0, KeepSize)
                                     Else
-                                        PCFS.Write(Buffer, 0, sizeRead)
+                                        WriteFS.Write(Buffer, 0, sizeRead)
                                     End If
 
-                                    bwCopyDSX.ReportProgress(0, (DSXFS.Position / StopLength) * 100)
+                                    bwCopyDSX.ReportProgress(0, (ReadFS.Position / StopLength) * 100)
                                     bwCopyDSX.ReportProgress(1, "Copying")
 
                                 End While
@@ -413,11 +413,11 @@ Partial Public Class Form1
                                 bwCopyDSX.ReportProgress(0, 0)
 
                                 Try
-                                    DSXFS.Close()
+                                    ReadFS.Close()
                                 Catch ex As Exception
                                 End Try
                                 Try
-                                    PCFS.Close()
+                                    WriteFS.Close()
                                 Catch ex As Exception
                                 End Try
 
@@ -427,19 +427,19 @@ Partial Public Class Form1
 
                                 If bwCopyDSX.CancellationPending = True Then
                                     Try
-                                        DSXFS.Close()
+                                        ReadFS.Close()
                                     Catch ex As Exception
                                     End Try
                                     Try
-                                        PCFS.Close()
+                                        WriteFS.Close()
                                     Catch ex As Exception
                                     End Try
                                     Exit Sub
                                 End If
 
-                                DSXFS = File.Open(CopyQueue(2), FileMode.Open, FileAccess.Read, FileShare.Read)
+                                ReadFS = File.Open(CopyQueue(2), FileMode.Open, FileAccess.Read, FileShare.Read)
 
-                                PCFS = File.Open(AppsTarget, FileMode.CreateNew, FileAccess.Write, FileShare.Read)
+                                WriteFS = File.Open(AppsTarget, FileMode.CreateNew, FileAccess.Write, FileShare.Read)
 
                                 bwCopyDSX.ReportProgress(0, 0)
                                 bwCopyDSX.ReportProgress(1, "Copying")
@@ -449,17 +449,17 @@ Partial Public Class Form1
 
                                 ' When not trimming, plain files stop at their own length rather
                                 ' than at field 3.
-                                Dim StopLength As Integer = IIf(chkTrimonCopy.Checked = True, CopyQueue(4), DSXFS.Length)
+                                Dim StopLength As Integer = IIf(chkTrimonCopy.Checked = True, CopyQueue(4), ReadFS.Length)
 
-                                While DSXFS.Position < StopLength
+                                While ReadFS.Position < StopLength
 
                                     If bwCopyDSX.CancellationPending = True Then
                                         Try
-                                            DSXFS.Close()
+                                            ReadFS.Close()
                                         Catch ex As Exception
                                         End Try
                                         Try
-                                            PCFS.Close()
+                                            WriteFS.Close()
                                         Catch ex As Exception
                                         End Try
                                         Exit Sub
@@ -467,27 +467,27 @@ Partial Public Class Form1
 
                                     ReDim Buffer(Buffer.Length - 1)
 
-                                    Dim sizeRead As Integer = DSXFS.Read(Buffer, 0, Buffer.Length)
+                                    Dim sizeRead As Integer = ReadFS.Read(Buffer, 0, Buffer.Length)
 
-                                    If chkTrimonCopy.Checked = True AndAlso PCFS.Position + Buffer.Length > StopLength Then
-                                        Dim KeepSize As Integer = StopLength - PCFS.Position
-                                        PCFS.Write(Buffer, 0, KeepSize)
+                                    If chkTrimonCopy.Checked = True AndAlso WriteFS.Position + Buffer.Length > StopLength Then
+                                        Dim KeepSize As Integer = StopLength - WriteFS.Position
+                                        WriteFS.Write(Buffer, 0, KeepSize)
                                     Else
-                                        PCFS.Write(Buffer, 0, sizeRead)
+                                        WriteFS.Write(Buffer, 0, sizeRead)
                                     End If
 
-                                    bwCopyDSX.ReportProgress(0, (DSXFS.Position / StopLength) * 100)
+                                    bwCopyDSX.ReportProgress(0, (ReadFS.Position / StopLength) * 100)
 
                                 End While
 
                                 bwCopyDSX.ReportProgress(0, 0)
 
                                 Try
-                                    DSXFS.Close()
+                                    ReadFS.Close()
                                 Catch ex As Exception
                                 End Try
                                 Try
-                                    PCFS.Close()
+                                    WriteFS.Close()
                                 Catch ex As Exception
                                 End Try
 
@@ -498,11 +498,11 @@ Partial Public Class Form1
                             ' below. A failed line is marked 100 and is not retried.
                             MsgBox("Cannot copy: " & vbTab & CopyQueue(6) & vbNewLine & ex.Message, MsgBoxStyle.Critical, "Error!")
                             Try
-                                DSXFS.Close()
+                                ReadFS.Close()
                             Catch ex2 As Exception
                             End Try
                             Try
-                                PCFS.Close()
+                                WriteFS.Close()
                             Catch ex2 As Exception
                             End Try
                             Try

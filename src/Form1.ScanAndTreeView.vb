@@ -574,35 +574,35 @@ Partial Public Class Form1
 
                                                     Array.Copy(rarHeaderBytes, 12, GameCode, 0, 4)
 
-                                                    Dim strCode As String = System.Text.Encoding.ASCII.GetString(GameCode)
+                                                    Dim rarGameCode As String = System.Text.Encoding.ASCII.GetString(GameCode)
 
-                                                    If strCode.Length = 4 Then
-                                                        Select Case strCode.Chars(3)
+                                                    If rarGameCode.Length = 4 Then
+                                                        Select Case rarGameCode.Chars(3)
                                                             Case "J"
-                                                                strCode = "NTR-" & strCode & "-JPN"
+                                                                rarGameCode = "NTR-" & rarGameCode & "-JPN"
                                                             Case "E"
-                                                                strCode = "NTR-" & strCode & "-USA"
+                                                                rarGameCode = "NTR-" & rarGameCode & "-USA"
                                                             Case "P"
-                                                                strCode = "NTR-" & strCode & "-EUR"
+                                                                rarGameCode = "NTR-" & rarGameCode & "-EUR"
                                                             Case "D"
-                                                                strCode = "NTR-" & strCode & "-NOE"
+                                                                rarGameCode = "NTR-" & rarGameCode & "-NOE"
                                                             Case "F"
-                                                                strCode = "NTR-" & strCode & "-NOE"
+                                                                rarGameCode = "NTR-" & rarGameCode & "-NOE"
                                                             Case "I"
-                                                                strCode = "NTR-" & strCode & "-ITA"
+                                                                rarGameCode = "NTR-" & rarGameCode & "-ITA"
                                                             Case "S"
-                                                                strCode = "NTR-" & strCode & "-SPA"
+                                                                rarGameCode = "NTR-" & rarGameCode & "-SPA"
                                                             Case "H"
-                                                                strCode = "NTR-" & strCode & "-HOL"
+                                                                rarGameCode = "NTR-" & rarGameCode & "-HOL"
                                                             Case "K"
-                                                                strCode = "NTR-" & strCode & "-KOR"
+                                                                rarGameCode = "NTR-" & rarGameCode & "-KOR"
                                                             Case "X"
-                                                                strCode = "NTR-" & strCode & "-EUU"
+                                                                rarGameCode = "NTR-" & rarGameCode & "-EUU"
                                                             Case "Y"
-                                                                strCode = "NTR-" & strCode & "-EUU"
+                                                                rarGameCode = "NTR-" & rarGameCode & "-EUU"
                                                         End Select
                                                     End If
-                                                    rarRowData(DataGridView1.Columns("colGameCode").Index) = strCode
+                                                    rarRowData(DataGridView1.Columns("colGameCode").Index) = rarGameCode
                                                     CardSize = rarHeaderBytes(20)
                                                     rarRowData(DataGridView1.Columns("colFileName").Index) = rarFoundFile.FileName.Trim
 
